@@ -85,17 +85,43 @@ End Function
 
 Function duplicate(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
+    ' DXCode and SAFIndex are not copied, so Update makes them anew for the copy.
+    duplicate = NewForm(Params, RecordToScript(ReadForm(Params), "DXCODE", "SAFINDEX"))
 
 End Function
 
 Function FormToScript(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
+    FormToScript = RecordToScript(ReadForm(Params))
+    ParamsValue(Params, "Script") = FormToScript
 
 End Function
 
 Function ScriptToForm(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
+    ScriptToForm = NewForm(Params, CStr(ParamsValue(Params, "Script")))
 
+End Function
+
+''' <summary>
+''' The form whose ID is in params ("ID", "1"), read in an object of its own.
+''' </summary>
+Private Function ReadForm(ByRef Params As SAFParamsTypeLib.ISAFParams) As ISAFObject
+    ReadForm = mSAFConnect.Parent.NewObject("SAFForms")
+    ReadForm.Filter = "ID=" & CLng(ParamsValue(Params, "ID", "1"))
+    ReadForm.Init()
+End Function
+
+''' <summary>
+''' Adds a form from a script through this object's own AddNew, Field and Update, so the save
+''' rules of Update apply; its ID is the result and goes back in params "ReturnID".
+''' </summary>
+Private Function NewForm(ByRef Params As SAFParamsTypeLib.ISAFParams, ByVal Script As String)
+    ISAFObject_AddNew()
+    ScriptToRecord(Me, Script)
+    Update()
+    NewForm = mData.Field("ID")
+    ParamsValue(Params, "ReturnID") = NewForm
 End Function
 
 Private Function UpdateTableStruc(ByRef params As SAFParamsTypeLib.ISAFParams)

@@ -40,4 +40,19 @@ Partial Public Class SAFLanguage
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the text of every key that the classes translate, one LMap call per key, in the
+    ''' system, English, Estonian and Russian columns. A field's name is followed directly by
+    ''' Err_MustHaveAValue, so that text begins with its own space.
+    ''' </summary>
+    Private Sub GenLanguageMapping()
+
+        Call LMap("Code", "Code", "Kood", "Код")
+        Call LMap("FileGUID", "File GUID", "Faili GUID", "GUID файла")
+        Call LMap("Err_MustHaveAValue", " must have a value", " peab olema täidetud", " должно иметь значение")
+        Call LMap("Err_SysRecordChange", "A system record cannot be changed", "Süsteemset kirjet ei saa muuta", "Системную запись нельзя изменить")
+        Call LMap("Err_SysRecordDelete", "A system record cannot be deleted", "Süsteemset kirjet ei saa kustutada", "Системную запись нельзя удалить")
+
+    End Sub
+
 End Class

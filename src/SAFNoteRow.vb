@@ -416,7 +416,7 @@ Err_:
 		End Get
 		Set(ByVal Value As Object)
 			' Object references, other than strings, are passed by reference. Plain values and
-			' strings go through LetField.
+			' strings go through let_Field.
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Field(pIndex) = Value
 			Else
@@ -426,12 +426,12 @@ Err_:
 				If InStr(1, pIndex, ".") > 0 Then
 					' The sys, TS and term attributes are switched on before the linked row is
 					' changed.
-					mData.LetAttributes(SAFTypeLibNET.ISAFObjectAttributeEnum.objAddSysField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTSField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTermField) = True
+					mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.objAddSysField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTSField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTermField, True)
 					Dim pos As Integer = InStr(1, pIndex, ".")
 					Dim clusteredRow As ISAFObject = mData.Field(Left(pIndex, pos - 1))
 					clusteredRow.Field(Mid(pIndex, pos + 1)) = Value
 				Else
-					mData.LetField(pIndex) = Value
+					mData.let_Field(pIndex, Value)
 				End If
 			End If
 		End Set
@@ -536,11 +536,11 @@ Err_:
 		End Get
 		Set(ByVal Value As Object)
 			' Set uses the same split as Field: references are assigned, and plain values go
-			' through LetAttributes.
+			' through let_Attributes.
 			If IsReference(Value) AndAlso Not TypeOf Value Is String Then
 				mData.Attributes(index) = Value
 			Else
-				mData.LetAttributes(index) = Value
+				mData.let_Attributes(index, Value)
 			End If
 		End Set
 	End Property

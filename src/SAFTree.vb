@@ -20,11 +20,23 @@ Imports Mellaria.SAF.ServFunctions
     ''' </summary>
     Private mErrorDescription As String = ""
     Public Function TreeToScript(ByRef Params As SAFPARAMSTYPELIB.ISAFParams) As Object
-        Return Nothing
+        Dim lTree As SAFTYPELIBNET.ISAFObject = mSAFConnect.Parent.NewObject("SAFTree")
+        lTree.Filter = "ID=" & CLng(ParamsValue(Params, "ID", "1"))
+        lTree.Init()
+        ParamsValue(Params, "Script") = RecordToScript(lTree)
+        Return ParamsValue(Params, "Script")
     End Function
 
+    ''' <summary>
+    ''' Adds a tree record from a script through this object's own AddNew, Field and Update; its
+    ''' ID is the result and goes back in params "ReturnID".
+    ''' </summary>
     Public Function ScriptToTree(ByRef Params As SAFPARAMSTYPELIB.ISAFParams) As Object
-        Return Nothing
+        AddNew()
+        ScriptToRecord(Me, CStr(ParamsValue(Params, "Script")))
+        Update()
+        ParamsValue(Params, "ReturnID") = mData.Field("ID")
+        Return mData.Field("ID")
     End Function
 
     ''' <summary>

@@ -92,7 +92,12 @@ Public Class SAFURights
             If pID <> 0 Then ParamsValue(params, "ID", "1") = pID
         End If
         vExecute = name
-        ISAFObject_Execute = mData.Execute(name, params, 0)
+        Select Case vExecute
+            Case "UpdateTableStruc"
+                ISAFObject_Execute = UpdateTableStruc(params)
+            Case Else
+                ISAFObject_Execute = mData.Execute(name, params, 0)
+        End Select
     End Function
 
     ''' <summary>

@@ -514,7 +514,7 @@ Public Class SAFUser
         End Get
     End Property
 
-    Property Item(ByVal pIndex As String) As Object Implements ISAFObject.Item
+    Property Item(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Item = mData.Field(pIndex)
         End Get
