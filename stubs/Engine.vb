@@ -190,41 +190,48 @@ Namespace Mellaria.SAF.SAFHost
             Return True
         End Function
 
-        ''' <summary>Saves the linked objects that wait for Update (a new outward one gives its ID to
-        ''' this record's key field), then this record: INSERT or UPDATE, read back.</summary>
+        ''' <summary>Saves this record (INSERT or UPDATE, read back) and the linked objects that
+        ''' wait for Update: an outward link (matched on the linked ID) first, a new one giving its
+        ''' ID to this record's key field; an inward one after, a new one taking this record's key.</summary>
         Public Function Update() As Boolean Implements ISAFObject.Update
-            For Each vName As String In mLinks.Keys.ToList()
-                Dim vLinked As ISAFObject = mLinks(vName)
-                Dim vNew As Boolean = CBool(If(vLinked.Attributes(ISAFObjectAttributeEnum.SAFAddNew), False))
-                If Not vNew AndAlso Not CBool(If(vLinked.Attributes(ISAFObjectAttributeEnum.SAFEdit), False)) Then Continue For
-                vLinked.Update()
-                Dim vField As ISAFField = mFields(vName)
-                If vNew AndAlso vField IsNot Nothing AndAlso String.Equals(vField.LinkProperty.Name, "ID", StringComparison.OrdinalIgnoreCase) Then
-                    Field(CStr(vField.LinkProperty.Value)) = vLinked.Field("ID")
+            SaveLinks(True)
+            If mMode <> EditMode.None Then
+                Dim vNames As List(Of String) = mBuffer.Keys.ToList()
+                Dim vValues As Object() = vNames.Select(Function(n) ToDb(mBuffer(n))).ToArray()
+                Dim vID As Object
+                If mMode = EditMode.AddNew Then
+                    mConnect.Run("INSERT INTO " & Table & If(vNames.Count = 0, " DEFAULT VALUES", " (" & String.Join(", ", vNames.Select(AddressOf Quote)) &
+                        ") VALUES (" & String.Join(", ", vNames.Select(Function(n, i) "@p" & i)) & ")"), vValues)
+                    vID = mConnect.Read("SELECT last_insert_rowid() AS ID")(0)("ID")
+                    mRows.Add(Nothing)
+                    mPos = mRows.Count - 1
+                Else
+                    vID = mRows(mPos)("ID")
+                    If vNames.Count > 0 Then
+                        mConnect.Run("UPDATE " & Table & " SET " & String.Join(", ", vNames.Select(Function(n, i) Quote(n) & "=@p" & i)) &
+                            " WHERE ID=@p" & vNames.Count, vValues.Append(vID).ToArray())
+                    End If
                 End If
-            Next
-            If mMode = EditMode.None Then Return True
-            Dim vNames As List(Of String) = mBuffer.Keys.ToList()
-            Dim vValues As Object() = vNames.Select(Function(n) ToDb(mBuffer(n))).ToArray()
-            Dim vID As Object
-            If mMode = EditMode.AddNew Then
-                mConnect.Run("INSERT INTO " & Table & If(vNames.Count = 0, " DEFAULT VALUES", " (" & String.Join(", ", vNames.Select(AddressOf Quote)) &
-                    ") VALUES (" & String.Join(", ", vNames.Select(Function(n, i) "@p" & i)) & ")"), vValues)
-                vID = mConnect.Read("SELECT last_insert_rowid() AS ID")(0)("ID")
-                mRows.Add(Nothing)
-                mPos = mRows.Count - 1
-            Else
-                vID = mRows(mPos)("ID")
-                If vNames.Count > 0 Then
-                    mConnect.Run("UPDATE " & Table & " SET " & String.Join(", ", vNames.Select(Function(n, i) Quote(n) & "=@p" & i)) &
-                        " WHERE ID=@p" & vNames.Count, vValues.Append(vID).ToArray())
-                End If
+                mRows(mPos) = mConnect.Read("SELECT * FROM " & Table & " WHERE ID=@p0", vID)(0)
+                mMode = EditMode.None
+                mBuffer.Clear()
             End If
-            mRows(mPos) = mConnect.Read("SELECT * FROM " & Table & " WHERE ID=@p0", vID)(0)
-            mMode = EditMode.None
-            mBuffer.Clear()
+            SaveLinks(False)
             Return True
         End Function
+
+        Private Sub SaveLinks(ByVal pOutward As Boolean)
+            For Each vName As String In mLinks.Keys.ToList()
+                Dim vLinked As ISAFObject = mLinks(vName)
+                Dim vField As ISAFField = mFields(vName)
+                If vField Is Nothing OrElse String.Equals(vField.LinkProperty.Name, "ID", StringComparison.OrdinalIgnoreCase) <> pOutward Then Continue For
+                Dim vNew As Boolean = CBool(If(vLinked.Attributes(ISAFObjectAttributeEnum.SAFAddNew), False))
+                If Not vNew AndAlso Not CBool(If(vLinked.Attributes(ISAFObjectAttributeEnum.SAFEdit), False)) Then Continue For
+                If vNew AndAlso Not pOutward Then vLinked.Field(vField.LinkProperty.Name) = Field(CStr(vField.LinkProperty.Value))
+                vLinked.Update()
+                If vNew AndAlso pOutward Then Field(CStr(vField.LinkProperty.Value)) = vLinked.Field("ID")
+            Next
+        End Sub
 
         Public Function Delete() As Boolean Implements ISAFObject.Delete
             If Not OnRecord Then Return False

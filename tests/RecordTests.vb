@@ -57,6 +57,10 @@ Public Class RecordTests
             ' With no linked record yet, the write makes one and the link field takes its ID.
             Dim vTree As Integer = vDb.Add("SAFUTrees", "SAFUSER.NAME", "Cid")
             Assert.Equal("Cid", vDb.Value("SELECT U.NAME AS V FROM SAFUTrees T JOIN SAFUser U ON U.ID=T.IDSAFUSER WHERE T.ID=" & vTree))
+            ' An inward link: the new linked record takes this record's ID.
+            vDb.Make("SAFForms", "SAFUDefault")
+            Dim vForm As Integer = vDb.Add("SAFForms", "CODE", "F1", "SAFUDEFAULT.COMMENTS", "note")
+            Assert.Equal("note", vDb.Value("SELECT COMMENTS AS V FROM SAFUDefault WHERE IDSAFFORMS=" & vForm))
         End Using
     End Sub
 
