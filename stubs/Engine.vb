@@ -51,6 +51,13 @@ Namespace Mellaria.SAF.SAFHost
             End Get
         End Property
 
+        ''' <summary>What the engine reads: its Query, else its table.</summary>
+        Private ReadOnly Property Source As String
+            Get
+                Return If(Query = "", Table, "(" & Query & ")")
+            End Get
+        End Property
+
         Public Property SAFConnect As ISAFConnect Implements ISAFObject.SAFConnect
             Get
                 Return mConnect
@@ -171,7 +178,7 @@ Namespace Mellaria.SAF.SAFHost
         End Function
 
         Public Function Requery(Optional ByVal pMemberQuery As Boolean = True, Optional ByVal pDeep As Boolean = False, Optional ByVal pLocalQuery As Boolean = False) As Boolean Implements ISAFObject.Requery
-            Dim vSQL As String = "SELECT * FROM " & If(Query = "", Table, "(" & Query & ")")
+            Dim vSQL As String = "SELECT * FROM " & Source
             If Filter <> "" Then vSQL &= " WHERE " & Filter
             If Order <> "" Then vSQL &= " ORDER BY " & Order
             mRows = mConnect.Read(vSQL)
@@ -280,7 +287,7 @@ Namespace Mellaria.SAF.SAFHost
 
         ''' <summary>From the current record on, the first whose ID the condition selects.</summary>
         Public Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFD_UpDown) As Boolean Implements ISAFObject.Find
-            Dim vIDs As New HashSet(Of Object)(mConnect.Read("SELECT ID FROM " & If(Query = "", Table, "(" & Query & ")") & " WHERE " & pFind).Select(Function(r) r("ID")))
+            Dim vIDs As New HashSet(Of Object)(mConnect.Read("SELECT ID FROM " & Source & " WHERE " & pFind).Select(Function(r) r("ID")))
             For i As Integer = Math.Max(mPos, 0) To mRows.Count - 1
                 If vIDs.Contains(mRows(i)("ID")) Then Return MoveTo(i)
             Next
