@@ -11,22 +11,13 @@ Public Class CommandTests
         End Sub
     End Class
 
-    Private Shared Function Run(ByVal pObject As ISAFObject, ByVal pCommand As String, ByVal ParamArray pValues() As Object) As ISAFParams
-        Dim vParams As ISAFParams = New SAFParams
-        For i As Integer = 0 To pValues.Length - 1 Step 2
-            If CStr(pValues(i)) = "ID" Then vParams.Value("ID", "1") = pValues(i + 1) Else vParams.Value(CStr(pValues(i))) = pValues(i + 1)
-        Next
-        pObject.Execute(pCommand, vParams)
-        Return vParams
-    End Function
-
     <Fact>
     Public Sub LanguageMappingGivesTheTexts()
         Using vDb As New TestDb
             Dim vLanguage As ISAFObject = vDb.Make("SAFLanguage", "SAFWidget")
             vDb.Add("SAFLanguage", "SYSTEM", "Old")
             Dim vRecorder As New Recorder
-            Run(vLanguage, "UpdateLanguageMapping", "Callback", vRecorder)
+            TestDb.Run(vLanguage, "UpdateLanguageMapping", "Callback", vRecorder)
             Assert.Equal({"enuSAFNotifyError", "SAFNotifyOther", "enuSAFNotifyComplete"}, vRecorder.Notes)
             Assert.Equal("5", vDb.Value("SELECT COUNT(*) AS V FROM SAFLanguage"))
             Assert.Equal("Code must have a value", vDb.Server.Translate("Code") & vDb.Server.Translate("Err_MustHaveAValue"))
@@ -44,9 +35,9 @@ Public Class CommandTests
     Public Sub CheckDeleteListIsRefilled()
         Using vDb As New TestDb
             Dim vCheck As ISAFObject = vDb.Make("SAFCheckDelete")
-            Run(vCheck, "UpdateCheckDeleteList")
+            TestDb.Run(vCheck, "UpdateCheckDeleteList")
             Dim vRecorder As New Recorder
-            Run(vDb.Server.NewObject("SAFCheckDelete"), "UpdateCheckDeleteList", "Callback", vRecorder)
+            TestDb.Run(vDb.Server.NewObject("SAFCheckDelete"), "UpdateCheckDeleteList", "Callback", vRecorder)
             Assert.Equal("1179", vDb.Value("SELECT COUNT(*) AS V FROM SAFCheckDelete"))
             Assert.Equal("SAFNotify_Start", vRecorder.Notes.First())
             Assert.Equal(12, vRecorder.Notes.Where(Function(n) n = "SAFNotify_Info").Count())
@@ -59,7 +50,7 @@ Public Class CommandTests
         Using vDb As New TestDb
             Dim vDay As ISAFObject = vDb.Make("SAFDay")
             Dim vWatch As Stopwatch = Stopwatch.StartNew()
-            Run(vDay, "UpdateTableStruc", "Action", "Update_View")
+            TestDb.Run(vDay, "UpdateTableStruc", "Action", "Update_View")
             Assert.True(vWatch.Elapsed.TotalSeconds < 30)
             Assert.Equal("21916|1990-01-01|2050-01-01", vDb.Value("SELECT COUNT(*) || '|' || MIN(SAFDATE) || '|' || MAX(SAFDATE) AS V FROM SAFDay"))
             ' 1990-01-01 is a Monday in week 1; 1996-12-29 a Sunday in week 52.
@@ -77,7 +68,7 @@ Public Class CommandTests
             Dim vFile As ISAFObject = vDb.Make("SAFFile")
             If pLastStrucChange <> 0 Then vDb.SetLastStrucChange(pLastStrucChange)
             vDb.Connect.ExecuteSQL("INSERT INTO SAFFile (NAME, FILEGUID) VALUES ('a', NULL)")
-            Run(vFile, "UpdateTableStruc", "Action", "Update_View")
+            TestDb.Run(vFile, "UpdateTableStruc", "Action", "Update_View")
             Assert.Equal(If(pFilled, "0", "1"), vDb.Value("SELECT COUNT(*) AS V FROM SAFFile WHERE FILEGUID IS NULL"))
         End Using
     End Sub
@@ -94,7 +85,7 @@ Public Class CommandTests
             Dim vKey As String = If(pType = "SAFForms", "CODE", "SAFINDEX")
             vDb.Add(pType, vKey, "A", "TYPE", 4)
             vDb.Add(pType, vKey, "B", "TYPE", 3)
-            Run(vObject, "UpdateTableStruc", "Action", "Update_View")
+            TestDb.Run(vObject, "UpdateTableStruc", "Action", "Update_View")
             Assert.Equal(pLeft, vDb.Value("SELECT COUNT(*) AS V FROM " & pType))
         End Using
     End Sub
@@ -115,7 +106,7 @@ Public Class CommandTests
             vDb.Add("SAFUserOption", "IDSAFUSER", 1, "CATEGORY", "Export", "NAME", "AddDebtsToDirectDebits")
             vDb.Add("SAFUserOption", "IDSAFUSER", 1, "CATEGORY", "A.SDInvoice", "NAME", "CombinedInvoice", "OPTVALUE", "1")
             vDb.Add("SAFUserOption", "IDSAFUSER", 1, "CATEGORY", "C", "NAME", "Pick")
-            Run(vOption, "UpdateTableStruc", "Action", "Update_View")
+            TestDb.Run(vOption, "UpdateTableStruc", "Action", "Update_View")
             Dim vFound As New List(Of String)
             For Each vSQL As String In {"OPTVALUE FROM SAFUserOption WHERE NAME='EnterDocument'", "NAME FROM SAFUserOption WHERE NAME LIKE '%DocNo'",
                                         "CATEGORY FROM SAFUserOption WHERE NAME='X'", "CATEGORY FROM SAFUserOption WHERE NAME='AddDebtsToDirectDebits'",
@@ -135,7 +126,7 @@ Public Class CommandTests
             Dim vRights As ISAFObject = vDb.Make("SAFURights", "SAFUser")
             If pLastStrucChange <> 0 Then vDb.SetLastStrucChange(pLastStrucChange)
             vDb.Add("SAFURights", "OBJECTNAME", "SAFUser", "FCONDITION", "#.NAME='Anna'")
-            Run(vRights, "UpdateTableStruc", "Action", "Update_View")
+            TestDb.Run(vRights, "UpdateTableStruc", "Action", "Update_View")
             Assert.Equal(pExpected, vDb.Value("SELECT FSQLCONDITION AS V FROM SAFURights"))
         End Using
     End Sub
@@ -150,13 +141,13 @@ Public Class CommandTests
             vDb.Add("SAFNoteRow", "IDSAFNOTE", vDone, "STATUS", "F")
             Dim vRow As Integer = vDb.Add("SAFNoteRow", "IDSAFNOTE", vOpen, "STATUS", "O")
             For Each vID As Integer In {vDone, vOpen, vType1}
-                Assert.Equal(vID, CInt(Run(vNote, "AfterUpdate", "ID", vID).Value("ReturnID")))
+                Assert.Equal(vID, CInt(TestDb.Run(vNote, "AfterUpdate", "ID", vID).Value("ReturnID")))
             Next
             Dim vStatus As String = "SELECT group_concat(STATUS || COALESCE(ENDDATE, '-'), '|') AS V FROM (SELECT * FROM SAFNote ORDER BY ID)"
             Dim vToday As String = Date.Today.ToString("yyyy-MM-dd")
             Assert.Equal("F" & vToday & "|O-|O-", vDb.Value(vStatus))
             vDb.Connect.ExecuteSQL("UPDATE SAFNoteRow SET STATUS='F'")
-            Assert.Equal(vRow, CInt(Run(vDb.Server.NewObject("SAFNoteRow"), "AfterUpdate", "ID", vRow).Value("ReturnID")))
+            Assert.Equal(vRow, CInt(TestDb.Run(vDb.Server.NewObject("SAFNoteRow"), "AfterUpdate", "ID", vRow).Value("ReturnID")))
             Assert.Equal("F" & vToday & "|F" & vToday & "|O-", vDb.Value(vStatus))
         End Using
     End Sub

@@ -1,13 +1,6 @@
 ''' <summary>SAFForms duplicate, FormToScript, ScriptToForm; SAFTree TreeToScript, ScriptToTree.</summary>
 Public Class ScriptTests
 
-    Private Shared Function Run(ByVal pObject As ISAFObject, ByVal pCommand As String, ByVal pName As String, ByVal pValue As Object) As ISAFParams
-        Dim vParams As ISAFParams = New SAFParams
-        If pName = "ID" Then vParams.Value("ID", "1") = pValue Else vParams.Value(pName) = pValue
-        pObject.Execute(pCommand, vParams)
-        Return vParams
-    End Function
-
     Private Shared Function Row(ByVal pDb As TestDb, ByVal pType As String, ByVal pID As Object, ByVal pColumns As String) As String
         Return pDb.Value("SELECT " & pColumns.Replace(",", " || '|' || ") & " AS V FROM " & pType & " WHERE ID=" & CInt(pID))
     End Function
@@ -17,7 +10,7 @@ Public Class ScriptTests
         Using vDb As New TestDb
             Dim vForms As ISAFObject = vDb.Make("SAFForms")
             Dim vID As Integer = vDb.Add("SAFForms", "CODE", "F1", "NAME", "First", "HEIGHT", 40)
-            Dim vParams As ISAFParams = Run(vForms, "FormToScript", "ID", vID)
+            Dim vParams As ISAFParams = TestDb.Run(vForms, "FormToScript", "ID", vID)
             Dim vScript As String = CStr(vParams.Value("Script"))
             Assert.Contains("CODE=F1" & vbLf, vScript)
             Assert.Contains("NAME=First" & vbLf, vScript)
@@ -32,9 +25,9 @@ Public Class ScriptTests
             Dim vForms As ISAFObject = vDb.Make("SAFForms")
             Dim vText As String = "line 1" & vbCrLf & "line\n 2" & vbLf & "\"
             Dim vID As Integer = vDb.Add("SAFForms", "CODE", "F1", "SCRIPT", vText, "LAYOUT", "a=b", "WIDTH", 7)
-            Dim vScript As Object = Run(vForms, "FormToScript", "ID", vID).Value("Script")
+            Dim vScript As Object = TestDb.Run(vForms, "FormToScript", "ID", vID).Value("Script")
             vDb.Connect.ExecuteSQL("DELETE FROM SAFForms")
-            Dim vParams As ISAFParams = Run(vForms, "ScriptToForm", "Script", vScript)
+            Dim vParams As ISAFParams = TestDb.Run(vForms, "ScriptToForm", "Script", vScript)
             Dim vNew As Integer = CInt(vParams.Value("ReturnID"))
             Dim vForm As ISAFObject = vDb.Server.NewObject("SAFForms")
             vForm.Init()
@@ -49,7 +42,7 @@ Public Class ScriptTests
         Using vDb As New TestDb
             Dim vForms As ISAFObject = vDb.Make("SAFForms")
             Dim vID As Integer = vDb.Add("SAFForms", "CODE", "F1", "NAME", "First", "SAFINDEX", "IX", "DXCODE", "DX")
-            Dim vCopy As Object = Run(vForms, "duplicate", "ID", vID).Value("ReturnID")
+            Dim vCopy As Object = TestDb.Run(vForms, "duplicate", "ID", vID).Value("ReturnID")
             Assert.Equal("F1|First|F1", Row(vDb, "SAFForms", vCopy, "CODE,NAME,SAFINDEX"))
             Assert.NotEqual("DX", Row(vDb, "SAFForms", vCopy, "DXCODE"))
             Assert.Equal("2", vDb.Value("SELECT COUNT(*) AS V FROM SAFForms"))
@@ -61,9 +54,9 @@ Public Class ScriptTests
         Using vDb As New TestDb
             Dim vTree As ISAFObject = vDb.Make("SAFTree")
             Dim vID As Integer = vDb.Add("SAFTree", "NAME", "Root", "NAMEEST", "Juur" & vbLf & "puu", "NLEVEL", 1)
-            Dim vScript As Object = Run(vTree, "TreeToScript", "ID", vID).Value("Script")
+            Dim vScript As Object = TestDb.Run(vTree, "TreeToScript", "ID", vID).Value("Script")
             Assert.Contains("NAME=Root" & vbLf, CStr(vScript))
-            Dim vNew As Object = Run(vTree, "ScriptToTree", "Script", vScript).Value("ReturnID")
+            Dim vNew As Object = TestDb.Run(vTree, "ScriptToTree", "Script", vScript).Value("ReturnID")
             Assert.NotEqual(vID, CInt(vNew))
             Assert.Equal("Root|Juur" & vbLf & "puu|1", Row(vDb, "SAFTree", vNew, "NAME,NAMEEST,NLEVEL"))
         End Using

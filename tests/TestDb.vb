@@ -31,6 +31,16 @@ Public Class TestDb
         Return CInt(vObject.Field("ID"))
     End Function
 
+    ''' <summary>Runs a command with params NAME, value... ("ID" as the record ID); the params after it.</summary>
+    Public Shared Function Run(ByVal pObject As ISAFObject, ByVal pCommand As String, ByVal ParamArray pValues() As Object) As ISAFParams
+        Dim vParams As ISAFParams = New SAFParams
+        For i As Integer = 0 To pValues.Length - 1 Step 2
+            If CStr(pValues(i)) = "ID" Then vParams.Value("ID", "1") = pValues(i + 1) Else vParams.Value(CStr(pValues(i))) = pValues(i + 1)
+        Next
+        pObject.Execute(pCommand, vParams)
+        Return vParams
+    End Function
+
     ''' <summary>Column V of the first row of a query.</summary>
     Public Function Value(ByVal pSQL As String) As String
         Return Convert.ToString(Server.InitObject(pSQL, "", "", "").Field("V"), Globalization.CultureInfo.InvariantCulture)
