@@ -114,11 +114,16 @@ End Function
 
 ''' <summary>
 ''' Adds a form from a script through this object's own AddNew, Field and Update, so the save
-''' rules of Update apply; its ID is the result and goes back in params "ReturnID".
+''' rules of Update apply; its ID is the result and goes back in params "ReturnID". A form that
+''' IsValid refuses is not saved, and its error description is raised.
 ''' </summary>
 Private Function NewForm(ByRef Params As SAFParamsTypeLib.ISAFParams, ByVal Script As String)
     ISAFObject_AddNew()
     ScriptToRecord(Me, Script)
+    If Not IsValid Then
+        ISAFObject_CancelUpdate()
+        Err.Raise(5, "SAFForms", mErrorDescription)
+    End If
     Update()
     NewForm = mData.Field("ID")
     ParamsValue(Params, "ReturnID") = NewForm

@@ -185,9 +185,14 @@ Namespace Mellaria.SAF.SAFHost
             Return MoveTo(0)
         End Function
 
+        ''' <summary>Starts a new record; a field with a DefaultValue gets it as the database works it out.</summary>
         Public Function AddNew() As Boolean Implements ISAFObject.AddNew
             MoveTo(mPos)
             mMode = EditMode.AddNew
+            For i As Integer = 0 To mFields.Count - 1
+                Dim vField As ISAFField = mFields(i)
+                If vField.DefaultValue <> "" Then mBuffer(vField.Name) = mConnect.Read("SELECT " & vField.DefaultValue & " AS V")(0)("V")
+            Next
             Return True
         End Function
 

@@ -166,11 +166,14 @@ Public Class RecordTests
     End Sub
 
     <Fact>
-    Public Sub FileNeedsAGuid()
+    Public Sub FileGetsAGuidAndNeedsOne()
         Using vDb As New TestDb
             Dim vFile As ISAFObject = vDb.Make("SAFFile")
-            vFile.AddNew()
-            vFile.Field("NAME") = "a.txt"
+            vDb.Add("SAFFile", "NAME", "a", "FILENAME", "a.txt")
+            vDb.Add("SAFFile", "NAME", "b", "FILENAME", "b.txt")
+            Assert.Equal("2", vDb.Value("SELECT COUNT(DISTINCT FILEGUID) AS V FROM SAFFile"))
+            vFile.Init()
+            vFile.Field("FILEGUID") = ""
             Assert.False(vFile.IsValid)
             Assert.Equal("FileGUIDErr_MustHaveAValue", CStr(vFile.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
         End Using

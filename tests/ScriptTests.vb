@@ -34,6 +34,9 @@ Public Class ScriptTests
             Assert.Equal(vNew, CInt(vForm.Field("ID")))
             Assert.Equal(vText, CStr(vForm.Field("SCRIPT")))
             Assert.Equal("F1|a=b|7|F1", Row(vDb, "SAFForms", vNew, "CODE,LAYOUT,WIDTH,SAFINDEX"))
+            Assert.Equal("CodeErr_MustHaveAValue", Assert.ThrowsAny(Of Exception)(Sub() TestDb.Run(vForms, "ScriptToForm", "Script", "NAME=No code")).Message)
+            Assert.Equal("Err_SysRecordChange", Assert.ThrowsAny(Of Exception)(Sub() TestDb.Run(vForms, "ScriptToForm", "Script", "CODE=F2" & vbLf & "SAFINDEX=SAFX")).Message)
+            Assert.Equal("1", vDb.Value("SELECT COUNT(*) AS V FROM SAFForms"))
         End Using
     End Sub
 
