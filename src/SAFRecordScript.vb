@@ -1,9 +1,5 @@
 Option Compare Text
 
-Imports System.Globalization
-Imports System.Text
-Imports Mellaria.SAF.SAFTypeLibNET
-
 ''' <summary>
 ''' The script text of a record, shared by SAFForms (FormToScript, ScriptToForm, duplicate) and
 ''' SAFTree (TreeToScript, ScriptToTree): one line NAME=value per stored field, ID left out. In a

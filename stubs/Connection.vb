@@ -1,11 +1,6 @@
 ' Stand-in for the framework's connection (ISAFConnect) over one SQLite database file. The
 ' project's SQL is SQL Server's; before SQLite runs it, the few forms the project sends are
 ' rewritten here.
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-Imports Microsoft.Data.Sqlite
-Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Namespace Mellaria.SAF.SAFHost
 

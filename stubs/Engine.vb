@@ -1,9 +1,6 @@
 ' Stand-in for the framework's record engine (the ISAFObject that a connection's GetISAFObjectImpl
 ' gives): rows of its query read into memory, edits buffered and written with parameters, link
 ' fields read as objects, and the table made from its fields.
-Imports System.Globalization
-Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Namespace Mellaria.SAF.SAFHost
 

@@ -1,5 +1,4 @@
 ' Stand-in for the framework's helper functions (ParamsValue, SQLDate, GetDXCode).
-Imports Mellaria.SAF.SAFParamsTypeLib
 
 Namespace Mellaria.SAF.ServFunctions
 

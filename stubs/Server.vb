@@ -1,10 +1,5 @@
 ' Stand-in for the framework's server (what a connection's Parent is): params, texts from the
 ' SAFLanguage table, server attributes that the host sets, and objects by type.
-Imports System.Reflection
-Imports System.Runtime.InteropServices
-Imports Microsoft.Data.Sqlite
-Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Namespace Mellaria.SAF.SAFHost
 

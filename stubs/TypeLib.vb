@@ -1,6 +1,5 @@
 ' Stand-in for the framework's type library (interfaces): the members that the project's classes
 ' implement or call, so that they compile and run against the stand-in engine in stubs/.
-Imports Mellaria.SAF.SAFParamsTypeLib
 
 Namespace Mellaria.SAF.SAFTypeLibNET
 
