@@ -86,13 +86,13 @@ End Function
 Function duplicate(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
     ' DXCode and SAFIndex are not copied, so Update makes them anew for the copy.
-    duplicate = NewForm(Params, RecordToScript(ReadForm(Params), "DXCODE", "SAFINDEX"))
+    duplicate = NewForm(Params, RecordToScript(ReadRecord(mSAFConnect, "SAFForms", Params), "DXCODE", "SAFINDEX"))
 
 End Function
 
 Function FormToScript(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
-    FormToScript = RecordToScript(ReadForm(Params))
+    FormToScript = RecordToScript(ReadRecord(mSAFConnect, "SAFForms", Params))
     ParamsValue(Params, "Script") = FormToScript
 
 End Function
@@ -101,15 +101,6 @@ Function ScriptToForm(ByRef Params As SAFParamsTypeLib.ISAFParams)
 
     ScriptToForm = NewForm(Params, CStr(ParamsValue(Params, "Script")))
 
-End Function
-
-''' <summary>
-''' The form whose ID is in params ("ID", "1"), read in an object of its own.
-''' </summary>
-Private Function ReadForm(ByRef Params As SAFParamsTypeLib.ISAFParams) As ISAFObject
-    ReadForm = mSAFConnect.Parent.NewObject("SAFForms")
-    ReadForm.Filter = "ID=" & CLng(ParamsValue(Params, "ID", "1"))
-    ReadForm.Init()
 End Function
 
 ''' <summary>

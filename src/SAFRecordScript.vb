@@ -9,6 +9,15 @@ Option Compare Text
 Friend Module SAFRecordScript
 
     ''' <summary>
+    ''' The record of type pType whose ID is in params ("ID", "1"), read in an object of its own.
+    ''' </summary>
+    Friend Function ReadRecord(ByVal pConnect As ISAFConnect, ByVal pType As String, ByVal pParams As ISAFParams) As ISAFObject
+        ReadRecord = pConnect.Parent.NewObject(pType)
+        ReadRecord.Filter = "ID=" & CLng(ParamsValue(pParams, "ID", "1"))
+        ReadRecord.Init()
+    End Function
+
+    ''' <summary>
     ''' The stored fields (those that are not links) of the current record of pData, but ID and
     ''' the fields named in pLeftOut.
     ''' </summary>

@@ -20,10 +20,7 @@ Imports Mellaria.SAF.ServFunctions
     ''' </summary>
     Private mErrorDescription As String = ""
     Public Function TreeToScript(ByRef Params As SAFPARAMSTYPELIB.ISAFParams) As Object
-        Dim lTree As SAFTYPELIBNET.ISAFObject = mSAFConnect.Parent.NewObject("SAFTree")
-        lTree.Filter = "ID=" & CLng(ParamsValue(Params, "ID", "1"))
-        lTree.Init()
-        ParamsValue(Params, "Script") = RecordToScript(lTree)
+        ParamsValue(Params, "Script") = RecordToScript(ReadRecord(mSAFConnect, "SAFTree", Params))
         Return ParamsValue(Params, "Script")
     End Function
 
