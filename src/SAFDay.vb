@@ -42,7 +42,7 @@ Public Class SAFDay
                 ' if the table already reaches 2050.
                 If lastStrucChange = 0 Then
                     curDate = #12/30/1899#
-                Else
+                ElseIf Not IsDBNull(tmpRS.Field("MxDate")) Then
                     curDate = tmpRS.Field("MxDate")
                 End If
 
@@ -50,8 +50,9 @@ Public Class SAFDay
             tmpRS = Nothing
 
             ' Rebuild when the sentinel is set, when the newest stored day is before 01-01-2050,
-            ' or when LastStrucChange is below 41093. If the recordset was at EOF, curDate keeps
-            ' the Date default of 01-01-0001, which is before 2050, so that also rebuilds.
+            ' or when LastStrucChange is below 41093. If the recordset was at EOF or the table is
+            ' empty, curDate keeps the Date default of 01-01-0001, which is before 2050, so that
+            ' also rebuilds.
             If curDate = #12/30/1899# Or curDate < #1/1/2050# Or lastStrucChange < 41093 Then
 
                 ' The table must be emptied first because SAFDATE has a unique index, and
@@ -86,7 +87,7 @@ Public Class SAFDay
         End If
 
         ' This runs for every Action, after any rebuild above has finished.
-        mData.Execute("UpdateTableStruc", params, 0)
+        Return mData.Execute("UpdateTableStruc", params, 0)
 
     End Function
 #End Region

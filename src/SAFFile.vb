@@ -63,7 +63,7 @@ Public Class SAFFile
 		End If
 		' The shared table update runs on every call, whether or not the one-time change above
 		' ran.
-		mData.Execute("UpdateTableStruc", params, 0)
+		Return mData.Execute("UpdateTableStruc", params, 0)
 	End Function
 
 	'''Executa un stored procedure din baza de date

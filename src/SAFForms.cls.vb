@@ -73,7 +73,7 @@ Private Function Update() As Boolean Implements ISAFObject.Update
     ' SaveDate and TS are set by separate calls to Now, so they can differ slightly.
     mData.Field("SaveDate") = [Now]
     ' DXCode is generated only when empty, so an existing value survives every later save.
-    If CStr(mData.Field("DXCode")) = "" Then mData.Field("DXCode") = GetDXCode(mData, "")
+    If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then mData.Field("DXCode") = GetDXCode(mData, "")
     mData.Field("TS") = [Now]
     ' An empty SAFIndex is filled from Code, so a new record whose Code begins with "SAF" becomes
     ' a system record from this save on. IsValid and OnDelete will then refuse to change or delete
@@ -134,7 +134,7 @@ Private Function UpdateTableStruc(ByRef params As SAFParamsTypeLib.ISAFParams)
         End If
     End If
 
-    mData.Execute("UpdateTableStruc", params)
+    UpdateTableStruc = mData.Execute("UpdateTableStruc", params)
 
 End Function
 

@@ -20,7 +20,7 @@ Partial Public Class SAFLanguage
         mSAFConnect.ExecuteSQL("DELETE FROM SAFLANGUAGE")
         If pParams.Exists("Callback") = True Then
             mCB = SAFServFunctions.ParamsValue(pParams, "CallBack")
-            mCB.Notify(1, enuSAFNotifyError, "Keeletabelite uuendamine...", 30)
+            mCB.Notify(1, SAFNotify_Start, "Keeletabelite uuendamine...", 30)
         End If
         GenLanguageMapping()
         ' mCB is a field and is assigned only when a callback is passed. A callback from an

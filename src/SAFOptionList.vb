@@ -37,7 +37,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             ' Records whose index begins with "SAF" after leading blanks are trimmed are built-in
             ' system records. Option Compare Text makes this test case-insensitive, so "saf..."
             ' and "Saf..." match as well.
-            If Left(Trim(CStr(mData.Field("SAFIndex"))), 3) = "SAF" Then
+            If Not IsDBNull(mData.Field("SAFIndex")) AndAlso Left(Trim(CStr(mData.Field("SAFIndex"))), 3) = "SAF" Then
                 ' With diagnostics on, system records pass this check and can be changed.
                 If Not CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SysDiagnostic)) Then
                     mErrorDescription = mSAFConnect.Parent.Translate("Err_SysRecordChange", SAFLanguageEnum.SAFLanguageEnglish, SAFLanguageEnum.SAFLanguageGreek)

@@ -36,8 +36,7 @@ Public Class SAFShortcut
             ' runs on a table without them.
             mSAFConnect.ExecuteSQL("delete from SAFShortcut where [Type]=4")
         End If
-        mData.Execute("UpdateTableStruc", params)
-        ' The result of the delegated call is not passed back, so callers always receive Nothing.
+        res = mData.Execute("UpdateTableStruc", params)
         Return res
     End Function
 

@@ -29,8 +29,7 @@ Public Class SAFURights
 
     ''' <summary>
     ''' Upgrade hook. It first rewrites stored filter conditions as SQL, then always hands the
-    ''' call on to the data layer. It has no return type and never assigns one, so callers get
-    ''' Nothing.
+    ''' call on to the data layer, whose result it returns.
     ''' </summary>
     Public Function UpdateTableStruc(ByRef pParams As ISAFParams)
         Dim vValue As String = ""
@@ -75,7 +74,7 @@ Public Class SAFURights
         End If
         ' Runs on every call, including when the version check or the action skips the rewrite
         ' above.
-        mData.Execute("UpdateTableStruc", pParams, 0)
+        UpdateTableStruc = mData.Execute("UpdateTableStruc", pParams, 0)
     End Function
 
 

@@ -13,8 +13,7 @@ Public Class SAFUserOption
     Private mParent As ISAFObject
     Private mErrorDescription As String
     ''' <summary>
-    ''' Always returns Nothing. The result of the generic UpdateTableStruc call at the end is
-    ''' discarded.
+    ''' Returns the result of the generic UpdateTableStruc call at the end.
     ''' </summary>
     Public Function UpdateTableStruc(ByRef params As ISAFParams)
         Dim lastStrucChange As Integer
@@ -76,7 +75,7 @@ Public Class SAFUserOption
         End If
         ' Runs for every caller and every action, so the generic structure update happens whether
         ' or not a migration above ran.
-        mData.Execute("UpdateTableStruc", params, 0)
+        UpdateTableStruc = mData.Execute("UpdateTableStruc", params, 0)
     End Function
 
 #Region "Interface ISAFObject"

@@ -210,7 +210,7 @@ Public Class SAFWidget
         ' An empty DXCode gets a generated one. A filled one is overwritten with Code only when
         ' the user option is on. Both happen before the save so the value is stored with the
         ' record.
-        If CStr(mData.Field("DXCode")) = "" Then
+        If IsDBNull(mData.Field("DXCode")) OrElse CStr(mData.Field("DXCode")) = "" Then
             mData.Field("DXCode") = SAFServFunctions.GetDXCode(mData, "")
         Else
             If CBool(mSAFConnect.GetUserOption(0, "GDocument", "UpdateRegisterXML", 0, False)) Then

@@ -129,8 +129,8 @@ Namespace Mellaria.SAF.SAFHost
             End Get
         End Property
 
-        ''' <summary>A stored value of the current record (an edit not yet saved included), or the
-        ''' linked object of a link field.</summary>
+        ''' <summary>A stored value of the current record (an edit not yet saved included; a stored
+        ''' NULL is DBNull), or the linked object of a link field.</summary>
         Public Property Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
             Get
                 Dim vField As ISAFField = mFields(pIndex)
@@ -138,7 +138,7 @@ Namespace Mellaria.SAF.SAFHost
                 Dim vValue As Object = Nothing
                 If mMode <> EditMode.None AndAlso mBuffer.TryGetValue(pIndex, vValue) Then Return vValue
                 If mMode = EditMode.AddNew OrElse Not OnRecord Then Return Nothing
-                mRows(mPos).TryGetValue(pIndex, vValue)
+                If mRows(mPos).TryGetValue(pIndex, vValue) AndAlso vValue Is Nothing Then Return DBNull.Value
                 If vField IsNot Nothing AndAlso TypeOf vValue Is String AndAlso Kind(vField) = "DATETIME" Then
                     Return Date.Parse(CStr(vValue), CultureInfo.InvariantCulture)
                 End If

@@ -18,7 +18,7 @@ Public Class CommandTests
             vDb.Add("SAFLanguage", "SYSTEM", "Old")
             Dim vRecorder As New Recorder
             TestDb.Run(vLanguage, "UpdateLanguageMapping", "Callback", vRecorder)
-            Assert.Equal({"enuSAFNotifyError", "SAFNotifyOther", "enuSAFNotifyComplete"}, vRecorder.Notes)
+            Assert.Equal({"SAFNotify_Start", "SAFNotifyOther", "enuSAFNotifyComplete"}, vRecorder.Notes)
             Assert.Equal("5", vDb.Value("SELECT COUNT(*) AS V FROM SAFLanguage"))
             Assert.Equal("Code must have a value", vDb.Server.Translate("Code") & vDb.Server.Translate("Err_MustHaveAValue"))
             vDb.Server.Language = "ESTONIAN"
@@ -45,10 +45,14 @@ Public Class CommandTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub DaysAreFilledInSeconds()
+    <Theory>
+    <InlineData(0)>
+    <InlineData(40000)>
+    Public Sub DaysAreFilledInSeconds(ByVal pLastStrucChange As Integer)
         Using vDb As New TestDb
             Dim vDay As ISAFObject = vDb.Make("SAFDay")
+            ' Set, it is below 41093; with no day stored yet the newest day is NULL.
+            If pLastStrucChange <> 0 Then vDb.SetLastStrucChange(pLastStrucChange)
             Dim vWatch As Stopwatch = Stopwatch.StartNew()
             TestDb.Run(vDay, "UpdateTableStruc", "Action", "Update_View")
             Assert.True(vWatch.Elapsed.TotalSeconds < 30)

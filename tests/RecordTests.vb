@@ -75,6 +75,10 @@ Public Class RecordTests
             Assert.IsType(Of Date)(vForm.Field("TS"))
             Assert.NotEqual("", CStr(vForm.Field("DXCODE")))
             Assert.Equal("F1", CStr(vForm.Field("SAFINDEX")))
+            vDb.Connect.ExecuteSQL("UPDATE SAFForms SET DXCODE=NULL")
+            vForm.Init()
+            vForm.Update()
+            Assert.NotEqual("", CStr(vForm.Field("DXCODE")))
             ' A set DXCODE and SAFINDEX stay as they are.
             vDb.Add("SAFForms", "CODE", "F2", "DXCODE", "D2", "SAFINDEX", "I2")
             Assert.Equal("D2|I2", vDb.Value("SELECT DXCODE || '|' || SAFINDEX AS V FROM SAFForms WHERE CODE='F2'"))
@@ -143,6 +147,11 @@ Public Class RecordTests
             Assert.NotEqual("", CStr(vObject.Field("DXCODE")))
             Assert.IsType(Of Date)(vObject.Field("TS"))
             Assert.Equal(5L, CLng(vObject.Field("SYS_FLAGS")))
+            ' A record stored with no DXCODE gets one when it is saved again.
+            vDb.Connect.ExecuteSQL("UPDATE " & pType & " SET DXCODE=NULL")
+            vObject.Init()
+            vObject.Update()
+            Assert.NotEqual("", CStr(vObject.Field("DXCODE")))
 
             ' With the user option on, a set DXCODE takes the CODE.
             vDb.Make("SAFUserOption")
