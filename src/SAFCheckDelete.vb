@@ -1462,15 +1462,11 @@ Public Class SAFCheckDelete
     End Function
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim tmpFunctionReturnValue As Boolean
-        tmpFunctionReturnValue = mData.AddNew()
-        ISAFObject_AddNew = tmpFunctionReturnValue
+        ISAFObject_AddNew = mData.AddNew()
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim tmpFunctionReturnValue As Boolean
-        tmpFunctionReturnValue = mData.Update()
-        ISAFObject_Update = tmpFunctionReturnValue
+        ISAFObject_Update = mData.Update()
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -69,7 +69,7 @@ Public Class SAFDay
                     ' and CWeekDay 1.
                     mSAFConnect.ExecuteSQL("INSERT INTO SAFDay " & "([SAFDate], [WeekNum], [CWeekDay]) " & "VALUES (" & _
                         SAFServFunctions.SQLDate(i, False, True) & ", " & _
-                        CStr(CShort(DatePart(DateInterval.WeekOfYear, Date.FromOADate(i), FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays))) & ", " & _
+                        CStr(DatePart(DateInterval.WeekOfYear, Date.FromOADate(i), FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)) & ", " & _
                         Weekday(Date.FromOADate(i), FirstDayOfWeek.Monday) & ")", SAFTypeLibNET.SQLExecuteEnum.SAFExecuteNoResults)
 
                     ' The test uses the date serial, not a row counter, so it fires on every

@@ -46,11 +46,11 @@ Public Class SAFFile
 	End Property
 
 	Private Function UpdateTableStruc(ByRef params As ISAFParams) As Object
-		Dim lastStarcChange As Integer
-		lastStarcChange = mSAFConnect.GetOption(0, "Database", "LastStrucChange", 0, False)
+		Dim lastStrucChange As Integer
+		lastStrucChange = mSAFConnect.GetOption(0, "Database", "LastStrucChange", 0, False)
 		' This one-time change runs only for the "Update_View" action while LastStrucChange is
 		' below 43059. A missing option reads as 0, so the change runs.
-		If CStr(SAFServFunctions.ParamsValue(params, "Action")) = "Update_View" AndAlso lastStarcChange < 43059 Then
+		If CStr(SAFServFunctions.ParamsValue(params, "Action")) = "Update_View" AndAlso lastStrucChange < 43059 Then
 
 			' The index on FileGUID is dropped first because SQL Server will not alter a
 			' column that an index depends on.

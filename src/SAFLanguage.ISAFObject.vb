@@ -224,9 +224,9 @@ Partial Public Class SAFLanguage
         End Get
     End Property
 
-    Private Property ISAFObject_Field_Index(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
-            ISAFObject_Field_Index = mData.Field(pIndex)
+            ISAFObject_Field = mData.Field(pIndex)
         End Get
         Set(ByVal Value As Object)
             ' Objects other than strings are stored as they are. A dotted name is split at its

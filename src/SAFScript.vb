@@ -58,7 +58,6 @@ Public Class SAFScript
             If pID <> 0 Then ParamsValue(params, "ID", "1") = pID
         End If
 
-        Dim nam As String = name
         ' Any ID travels inside params, so the engine always receives 0 here.
         Return mData.Execute(name, params, 0)
     End Function

@@ -461,10 +461,10 @@ Public Class SAFUDefault
                     ' The link-change attribute is set on mData before the linked object is
                     ' written.
                     mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttrLinkChange, True)
-                    Dim vbPoint As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
+                    Dim dotPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim oItem As SAFTypeLibNET.ISAFObject
-                    oItem = CType(mData.Field(Left(pIndex, vbPoint - 1)), SAFTypeLibNET.ISAFObject)
-                    oItem.Field(Mid(pIndex, vbPoint + 1)) = value
+                    oItem = mData.Field(Left(pIndex, dotPos - 1))
+                    oItem.Field(Mid(pIndex, dotPos + 1)) = value
                 Else
                     mData.let_Field(pIndex, value)
                 End If

@@ -425,15 +425,11 @@ Public Class SAFUser
     End Function
 
     Function AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim mRez As Boolean = False
-        mRez = mData.AddNew()
-        AddNew = mRez
+        AddNew = mData.AddNew()
     End Function
 
     Function Update() As Boolean Implements ISAFObject.Update
-        Dim mRez As Boolean = False
-        mRez = mData.Update()
-        Update = mRez
+        Update = mData.Update()
     End Function
 
     Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

@@ -308,7 +308,7 @@ Public Class SAFWidget
                     ' child's field is written.
                     mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectRecurseForward, True)
                     Dim index As Integer = InStr(1, pIndex, ".")
-                    Dim child As ISAFObject = CType(mData.Field(Left(pIndex, index - 1)), ISAFObject)
+                    Dim child As ISAFObject = mData.Field(Left(pIndex, index - 1))
                     child.Field(Mid(pIndex, index + 1)) = value
                 Else
                     mData.let_Field(pIndex, value)
