@@ -52,7 +52,7 @@ End Select
         lFields = mData.Fields
         lFields.Clear()
 
-        ' ID is the key field and carries the clustered index reported under kSAFClusteredIndex.
+        ' ID is the key field and carries the clustered index reported under SAFOA_ClusterSettings.
         lField = lFields.newField()
         With lField
             .Name = "ID"
@@ -296,9 +296,9 @@ End Select
                 mData.Field(pIndex) = value
             Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' Link-field access is switched on before the linked object is read, and it
+                    ' Writing by path is switched on before the linked object is read, and it
                     ' stays on afterwards.
-                    mData.Attributes(ISAFObjectAttributeEnum.kSAFLinkFieldsAllowed) = True
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
 
                     Dim index As Integer
                     Dim cursor As ISAFObject
@@ -366,7 +366,7 @@ End Select
 
 
     ''' <summary>
-    ''' On failure, the engine's full error text is saved so that Attributes(kSAFAllErrors) can
+    ''' On failure, the engine's full error text is saved so that Attributes(SAFOA_IsValidErrorDescription) can
     ''' return it. A later successful check does not clear the saved text.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
@@ -376,7 +376,7 @@ End Select
             lOK = mData.IsValid
 
             If Not lOK Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.kSAFAllErrors))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
 
                 Return False
             Else
@@ -410,7 +410,7 @@ End Select
         Get
             Select Case index
 
-            Case ISAFObjectAttributeEnum.kSAFClusteredIndex
+            Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                 Dim lParams As ISAFParams
                 lParams = mSAFConnect.Parent.newISAFParams
 
@@ -423,33 +423,33 @@ End Select
 
                 Exit Property
 
-            Case ISAFObjectAttributeEnum.kSAFQBEFields
+            Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                 ' Bounds (5, 2) give 6 rows of 3 columns each: kind, field name and flag.
-                Dim vQBEFields(5, 2) As Object
+                Dim vDependents(5, 2) As Object
 
-                vQBEFields(0, 0) = "SAFShortcut"
-                vQBEFields(0, 1) = "IDGRFILTER"
-                vQBEFields(0, 2) = True
-                vQBEFields(1, 0) = "SAFShortcut"
-                vQBEFields(1, 1) = "IDSEQUENCE"
-                vQBEFields(1, 2) = True
-                vQBEFields(2, 0) = "SAFShortcut"
-                vQBEFields(2, 1) = "IDINDATA"
-                vQBEFields(2, 2) = True
-                vQBEFields(3, 0) = "SAFUDefault"
-                vQBEFields(3, 1) = "IDGRFILTER"
-                vQBEFields(3, 2) = True
-                vQBEFields(4, 0) = "SAFUDefault"
-                vQBEFields(4, 1) = "IDINDATA"
-                vQBEFields(4, 2) = True
-                vQBEFields(5, 0) = "SAFUDefault"
-                vQBEFields(5, 1) = "IDSEQUENCE"
-                vQBEFields(5, 2) = True
-                Return vQBEFields
+                vDependents(0, 0) = "SAFShortcut"
+                vDependents(0, 1) = "IDGRFILTER"
+                vDependents(0, 2) = True
+                vDependents(1, 0) = "SAFShortcut"
+                vDependents(1, 1) = "IDSEQUENCE"
+                vDependents(1, 2) = True
+                vDependents(2, 0) = "SAFShortcut"
+                vDependents(2, 1) = "IDINDATA"
+                vDependents(2, 2) = True
+                vDependents(3, 0) = "SAFUDefault"
+                vDependents(3, 1) = "IDGRFILTER"
+                vDependents(3, 2) = True
+                vDependents(4, 0) = "SAFUDefault"
+                vDependents(4, 1) = "IDINDATA"
+                vDependents(4, 2) = True
+                vDependents(5, 0) = "SAFUDefault"
+                vDependents(5, 1) = "IDSEQUENCE"
+                vDependents(5, 2) = True
+                Return vDependents
 
             ' This returns the text saved by the last failed IsValid, not the engine's own value.
             ' It is empty until a check fails.
-            Case ISAFObjectAttributeEnum.kSAFAllErrors
+            Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                 ISAFObject_Attributes = mErrorDescription
 
                 Exit Property

@@ -32,7 +32,7 @@ Public Class SAFCheckDelete
     Private mParent As ISAFObject
 
     ''' <summary>
-    ''' Error text copied from mData by IsValid and returned for SAFOAerror. It is empty until the
+    ''' Error text copied from mData by IsValid and returned for SAFOA_IsValidErrorDescription. It is empty until the
     ''' first failed check.
     ''' </summary>
     Private mErrorDescription As String = ""
@@ -1391,7 +1391,7 @@ Public Class SAFCheckDelete
                 .Attributes(ISAFFieldAttributeEnum.SAFFAhidden) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFAnoNull) = True
                 ' ID is hidden, may not be null and is the primary key, matching "Primary" and
-                ' "Clustered" in SAFOAstruct.
+                ' "Clustered" in SAFOA_ClusterSettings.
                 .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(fld)
@@ -1424,7 +1424,7 @@ Public Class SAFCheckDelete
                 .Attributes(ISAFFieldAttributeEnum.SAFFAsystem) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFAnoEdit) = True
                 ' SAFTYPE is the only indexed name column. The same index appears as
-                ' I_SAFCheckDelete_SAFTYPE in SAFOAstruct.
+                ' I_SAFCheckDelete_SAFTYPE in SAFOA_ClusterSettings.
                 .IndexType = IndexTypeEnum.IndexSecondary
             End With
             .Add(fld)
@@ -1554,9 +1554,9 @@ Public Class SAFCheckDelete
                     ' object in field "A" receives the name "B.C", dots included. A name that
                     ' starts with a dot reads the field whose name is the empty string.
                     If InStr(1, pIndex, ".") > 0 Then
-                        ' SAFOAfullSet is set on mData each time a dotted name is written and is
+                        ' SAFOA_LetFieldByPath is set on mData each time a dotted name is written and is
                         ' not cleared anywhere in this class.
-                        mData.Attributes(ISAFObjectAttributeEnum.SAFOAfullSet) = True
+                        mData.Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                         Dim pos As Integer = InStr(1, pIndex, ".")
                         Dim tmpOBJ As SAFTypeLibNET.ISAFObject
                         ' The field read here must hold an ISAFObject. If it holds Nothing, the
@@ -1610,7 +1610,7 @@ Public Class SAFCheckDelete
     End Property
 
     ''' <summary>
-    ''' Reports mData's validity. On failure it also stores mData's error text so that SAFOAerror
+    ''' Reports mData's validity. On failure it also stores mData's error text so that SAFOA_IsValidErrorDescription
     ''' can return it later.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
@@ -1619,9 +1619,9 @@ Public Class SAFCheckDelete
             res = mData.IsValid
             If Not res Then
                 ' The error text is copied from mData only when the check fails. A later
-                ' successful check leaves it in place, so SAFOAerror can report the text of an
+                ' successful check leaves it in place, so SAFOA_IsValidErrorDescription can report the text of an
                 ' older failure. Before the first failure it is the empty string.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOAerror)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -1651,7 +1651,7 @@ Public Class SAFCheckDelete
                 ' primary key there, and the secondary index named I_SAFCheckDelete_SAFTYPE covers
                 ' SAFTYPE, the field InitFields marks IndexSecondary. Renaming either field means
                 ' changing both places. A new params set is built on every read.
-                Case ISAFObjectAttributeEnum.SAFOAstruct
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams
                     ParamsValue(params, "Clustered") = "ID"
@@ -1659,7 +1659,7 @@ Public Class SAFCheckDelete
                     ParamsValue(params, "I_SAFCheckDelete_SAFTYPE", _
                                 "Field_1") = "SAFTYPE"
                     ISAFObject_Attributes = params
-                Case ISAFObjectAttributeEnum.SAFOAerror
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                 ' SAFOAedit, SAFOAdelete and SAFOAhidden are fixed answers and never consult
                 ' mData. AddNew, Update and Delete still forward to mData without looking at them.

@@ -145,7 +145,7 @@ Public Class SAFDay
             'acum le punem vizibile, ca sa le setam din projectDefault!
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
             ' The unique index means the table holds at most one row per date. The
-            ' SAFObjectSimulateStruct attribute reports the same index.
+            ' SAFOA_ClusterSettings attribute reports the same index.
             .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeUnique
         End With
 
@@ -279,8 +279,8 @@ Public Class SAFDay
             pos = InStr(1, pIndex, ".")
 
             If pos > 0 Then
-                ' These attributes remain set on mData after this call.
-                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectEnsureExistent Or SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectFollowLinks, True)
+                ' This attribute remains set on mData after this call.
+                mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                 tmpObj = mData.Field(Left(pIndex, pos - 1))
                 tmpObj.Field(Mid(pIndex, pos + 1)) = Value
             Else
@@ -329,7 +329,7 @@ Public Class SAFDay
     End Property
 
     ''' <summary>
-    ''' When mData is invalid, its last error is copied here so that Attributes(SAFObjectLastError)
+    ''' When mData is invalid, its last error is copied here so that Attributes(SAFOA_IsValidErrorDescription)
     ''' can return it.
     ''' </summary>
     Private ReadOnly Property IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
@@ -339,7 +339,7 @@ Public Class SAFDay
             res = mData.IsValid
 
             If res = False Then
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectLastError)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 IsValid = False
                 Exit Property
             End If
@@ -368,7 +368,7 @@ Public Class SAFDay
 
                 ' Describes a clustered primary index on ID and the index I_SAFDay_SAFDATE on
                 ' SAFDATE, matching InitFields.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectSimulateStruct
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     tmpPrms = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(tmpPrms, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(tmpPrms, "Primary") = "ID"
@@ -378,7 +378,7 @@ Public Class SAFDay
                     Exit Property
 
                 ' Only IsValid updates this value. It is empty until a validity check has failed.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectLastError
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Attributes = mErrorDescription : Exit Property
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectFilterOnFly
                     Attributes = False : Exit Property

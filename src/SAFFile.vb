@@ -18,7 +18,7 @@ Public Class SAFFile
 	Private mParent As ISAFObject
 
 	''' <summary>
-	''' This is set only by IsValid and read back through soaLastErrorDesc.
+	''' This is set only by IsValid and read back through SAFOA_IsValidErrorDescription.
 	''' </summary>
 	Private mErrorDescription As String = ""
 
@@ -27,7 +27,7 @@ Public Class SAFFile
 			' The shared layer's own check runs first, so its error text is reported instead
 			' of the FileGUID message.
 			If Not mData.IsValid Then
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.soaLastErrorDesc))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
 				Return False
 			End If
 			' With no current record there is no FileGUID to check, so the object counts as
@@ -315,9 +315,9 @@ Public Class SAFFile
 				' Any further dots stay in the right-hand part and are resolved by that
 				' object.
 				If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-					' soaSilentException is set on mData, not on the nested object that
+					' SAFOA_LetFieldByPath is set on mData, not on the nested object that
 					' receives the value.
-					mData.let_Attributes(ISAFObjectAttributeEnum.soaSilentException, True)
+					mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
 					Dim locInd As Integer
 					locInd = InStr(1, pIndex, ".", CompareMethod.Binary)
 					CType(mData.Field(Left(pIndex, locInd - 1)), ISAFObject).Field(Mid(pIndex, locInd + 1)) = value
@@ -381,13 +381,13 @@ Public Class SAFFile
 			Select Case index
 				' The clustered and primary index are both reported on ID, matching the
 				' primary key set in InitFields.
-				Case ISAFObjectAttributeEnum.soaClusteredIndexInfo
+				Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
 					Dim params As ISAFParams
 					params = mSAFConnect.Parent.newISAFParams
 					SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
 					SAFServFunctions.ParamsValue(params, "Primary") = "ID"
 					Attributes = params
-				Case ISAFObjectAttributeEnum.soaReferredBy
+				Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
 					Dim referedBy As Object(,)
 					' The bounds are inclusive, so there are 22 rows (0 to 21) and 3 columns:
 					' the referring object, its link field, and a flag. Adding a referrer
@@ -416,7 +416,7 @@ Public Class SAFFile
 					referedBy(20, 0) = "WRPersonVacation" : referedBy(20, 1) = "IDSAFFILE" : referedBy(20, 2) = True
 					referedBy(21, 0) = "WRPersonAuto" : referedBy(21, 1) = "IDSAFFILE" : referedBy(21, 2) = True
 					Attributes = referedBy
-				Case ISAFObjectAttributeEnum.soaLastErrorDesc
+				Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
 					Return mErrorDescription
 				' Translation is reported as inactive, and this object is not a translation
 				' owner.

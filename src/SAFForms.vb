@@ -48,7 +48,7 @@ Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         ' The generic object's own check comes first. Its error text is copied so the
         ' ErrorDescription attribute returns it.
         If Not mData.IsValid Then
-            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanErrorDescription)
+            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
             Return False
         End If
         ' With no current record there is nothing to check, so the object counts as valid.
@@ -583,9 +583,9 @@ Private Property ISAFObject_Field(ByVal pIndex As String) As Object Implements I
             ' names a linked object on this record, and the rest is set on that object. Non-string
             ' object values never take this path.
             If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' The change happens in the linked object, so this record is flagged as changed by
-                ' hand.
-                mData.Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanChanged) = True
+                ' The change happens in the linked object, so mData is told that a field is written
+                ' by path.
+                mData.Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                 Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim o As ISAFObject = mData.Field(Left(pIndex, i - 1))
                 o.Field(Mid(pIndex, i + 1)) = Value
@@ -663,7 +663,7 @@ End Property
 Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
     Get
         Select Case index
-            Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanSearch
+            Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                 Dim Ret As ISAFParams
                 Ret = mSAFConnect.Parent.newISAFParams
                 ' These index definitions must stay in step with the IndexType values in
@@ -678,7 +678,7 @@ Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) A
                 ParamsValue(Ret, "I_SAFForms_NAME", "Field_1") = "NAME"
                 ParamsValue(Ret, "I_SAFForms_IDFIRST", "Field_1") = "IDFIRST"
                 Return Ret
-            Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanCascade
+            Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                 ' VB bounds are inclusive, so this is 4 rows by 3 columns. Each row holds a table,
                 ' its column that refers to this form's ID, and a flag. The flag is True only for
                 ' SAFUDefault and the IDFIRST self-link.
@@ -696,7 +696,7 @@ Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) A
                 Ret(3, 1) = "IDFIRST"
                 Ret(3, 2) = True
                 Return Ret
-            Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanErrorDescription
+            Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                 Return mErrorDescription
             Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanArchive
                 Return False

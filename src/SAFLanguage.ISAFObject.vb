@@ -73,7 +73,7 @@ Partial Public Class SAFLanguage
             With fld
                 .Name = "ID"
                 .FType = SAFint
-                ' ID is the only mandatory field and the only one with IndexOnly. SAFValueList
+                ' ID is the only mandatory field and the only one with IndexOnly. SAFOA_ClusterSettings
                 ' names it as both the clustered and the primary key.
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIndexed) = True
@@ -119,7 +119,7 @@ Partial Public Class SAFLanguage
             .Add(fld)
             fld = .newField()
             With fld
-                ' SAFINDEX has no IndexType and no entry in SAFValueList. It is the only text
+                ' SAFINDEX has no IndexType and no entry in SAFOA_ClusterSettings. It is the only text
                 ' column without an index.
                 .Name = "SAFINDEX"
                 .FType = SAFMemo
@@ -237,7 +237,7 @@ Partial Public Class SAFLanguage
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 Dim obj As ISAFObject
                 Dim p As Integer
-                mData.Attributes(SAFCompound) = True
+                mData.Attributes(SAFOA_LetFieldByPath) = True
                 p = InStr(1, pIndex, ".", CompareMethod.Binary)
                 obj = mData.Field(Left(pIndex, p - 1))
                 obj.Field(Mid(pIndex, p + 1)) = Value
@@ -289,9 +289,9 @@ Partial Public Class SAFLanguage
         Get
             ISAFObject_IsValid = mData.IsValid
             ' On failure the data object's error text is copied, so a later read of
-            ' Attributes(SAFErrorDescription) returns it.
+            ' Attributes(SAFOA_IsValidErrorDescription) returns it.
             If Not ISAFObject_IsValid Then
-                mErrorDescription = mData.Attributes(SAFErrorDescription)
+                mErrorDescription = mData.Attributes(SAFOA_IsValidErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ISAFObject_IsValid = True
@@ -311,11 +311,11 @@ Partial Public Class SAFLanguage
 
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
-            ' SAFValueList builds a new parameter set on every read. Its index entries must
+            ' SAFOA_ClusterSettings builds a new parameter set on every read. Its index entries must
             ' match the fields given IndexAdditional in InitFields, and its ID entries must
             ' match the ID field.
             Select Case index
-                Case SAFValueList
+                Case SAFOA_ClusterSettings
                     Dim PKS As ISAFParams
                     PKS = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(PKS, "Clustered") = "ID"
@@ -325,7 +325,7 @@ Partial Public Class SAFLanguage
                     SAFServFunctions.ParamsValue(PKS, "I_SAFLanguage_RUSSIAN", "Field_1") = "RUSSIAN"
                     SAFServFunctions.ParamsValue(PKS, "I_SAFLanguage_SYSTEM", "Field_1") = "SYSTEM"
                     ISAFObject_Attributes = PKS
-                Case SAFErrorDescription
+                Case SAFOA_IsValidErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                 ' Edit and AddNew always read as False and Finished always reads as True,
                 ' whatever the state of mData.

@@ -28,7 +28,7 @@ Public Class SAFNote
     Private mParent       As SAFTypeLibNET.ISAFObject
     ''' <summary>
     ''' Written only when IsValid fails and never cleared. After a later successful check,
-    ''' sfaErrorDescription still returns the previous text.
+    ''' SAFOA_IsValidErrorDescription still returns the previous text.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -251,7 +251,7 @@ CatchErr:
             tmpField = .newField
             With tmpField
                 ' Unlike the other link IDs, IDEREMPLOYEE and IDSAFNOTETYPE get no IndexType. They
-                ' are also absent from the index list in sfaClusterPrimary, and the two places
+                ' are also absent from the index list in SAFOA_ClusterSettings, and the two places
                 ' must stay in step.
                 .Name = "IDEREMPLOYEE"
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
@@ -512,8 +512,8 @@ CatchErr:
                 ' A name of the form "Link.Field" sets Field on the linked object named Link. Only
                 ' the first dot splits the name, so "A.B.C" sets field "B.C" on A.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' This sets sfaForceQualifier on mData, and nothing here resets it afterwards.
-                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sfaForceQualifier, True)
+                    ' This sets SAFOA_LetFieldByPath on mData, and nothing here resets it afterwards.
+                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                     Dim pPos As Integer
                     pPos = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim tmpObject As SAFTypeLibNET.ISAFObject
@@ -568,7 +568,7 @@ CatchErr:
     End Property
 
     ''' <summary>
-    ''' On failure, the data layer's error text is copied so that sfaErrorDescription can return it.
+    ''' On failure, the data layer's error text is copied so that SAFOA_IsValidErrorDescription can return it.
     ''' At EOF the result is True, the same as for a valid record.
     ''' </summary>
     Private ReadOnly Property SAFTypeLibNET_ISAFObject_IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
@@ -576,7 +576,7 @@ CatchErr:
             Dim mRet As Boolean
             mRet = mData.IsValid
             If Not mRet Then
-                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.sfaErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
                 SAFTypeLibNET_ISAFObject_IsValid = False
                 Exit Property
             ElseIf mData.EOF Then
@@ -606,7 +606,7 @@ CatchErr:
             Select Case index
                 ' Describes the table's indexes: ID clustered and primary, plus one single-field
                 ' index I_SAFNote_<field> for each field marked eIndexed in InitFields.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sfaClusterPrimary
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     tmpParams = mSAFConnect.Parent.newISAFParams
                     With tmpParams
                         ParamsValue(tmpParams, "Clustered") = "ID"
@@ -619,7 +619,7 @@ CatchErr:
                         ParamsValue(tmpParams, "I_SAFNote_IDSAFFILE", "Field_1") = "IDSAFFILE"
                     End With
                     SAFTypeLibNET_ISAFObject_Attributes = tmpParams
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.etResultXMLDoc
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     ' One row with three columns: the child object, its link field back to this
                     ' note, and False.
                     ReDim data(0, 2)
@@ -627,7 +627,7 @@ CatchErr:
                     data(0, 1) = "IDSAFNOTE"
                     data(0, 2) = False
                     SAFTypeLibNET_ISAFObject_Attributes = data
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.sfaErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     SAFTypeLibNET_ISAFObject_Attributes = mErrorDescription
                 ' This and etReadOnly are always False for this class and never reach mData.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.etNoXMLDataIsLoaded

@@ -15,7 +15,7 @@ Imports Mellaria.SAF.ServFunctions
 	Dim mParent As ISAFObject
 	
 	''' <summary>
-	''' Filled only when IsValid fails and returned by the objErrorDescription attribute. Until then
+	''' Filled only when IsValid fails and returned by the SAFOA_IsValidErrorDescription attribute. Until then
 	''' it stays empty.
 	''' </summary>
 	Dim mErrorDescription As String = ""
@@ -76,7 +76,7 @@ Err_:
 	
 	''' <summary>
 	''' Rebuilds the field list from scratch. The three indexNotUnique fields must match the index
-	''' names listed in the objLinkObjectParams attribute.
+	''' names listed in the SAFOA_ClusterSettings attribute.
 	''' </summary>
 	Private Sub InitFields()
 		Dim oField As ISAFField
@@ -424,9 +424,9 @@ Err_:
 				' STATUS on the object held in the SAFNOTE field. Only the first dot splits the
 				' name, so "A.B.C" passes "B.C" on to A.
 				If InStr(1, pIndex, ".") > 0 Then
-					' The sys, TS and term attributes are switched on before the linked row is
+					' Writing by path is switched on before the linked row is
 					' changed.
-					mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.objAddSysField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTSField Or SAFTypeLibNET.ISAFObjectAttributeEnum.objAddTermField, True)
+					mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
 					Dim pos As Integer = InStr(1, pIndex, ".")
 					Dim clusteredRow As ISAFObject = mData.Field(Left(pIndex, pos - 1))
 					clusteredRow.Field(Mid(pIndex, pos + 1)) = Value
@@ -479,10 +479,10 @@ Err_:
 	Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
 		Get
 			Dim bValid As Boolean = mData.IsValid
-			' The engine's error text is kept so the objErrorDescription attribute can return it
+			' The engine's error text is kept so the SAFOA_IsValidErrorDescription attribute can return it
 			' after validation fails.
 			If Not bValid Then
-				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.objErrorDescription)
+				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
 				ISAFObject_IsValid = False
 			Else
 				If mData.EOF Then
@@ -509,7 +509,7 @@ Err_:
 				' A fresh params object is built on each read. Clustered and Primary name this
 				' table's columns, and the index entries must match the indexNotUnique fields in
 				' InitFields.
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.objLinkObjectParams
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
 					Dim linkParams As ISAFParams
 					linkParams = mSAFConnect.Parent.newISAFParams
 					SAFServFunctions.ParamsValue(linkParams, "Clustered") = "IDSAFNote"
@@ -519,7 +519,7 @@ Err_:
 					SAFServFunctions.ParamsValue(linkParams, "I_SAFNoteRow_IDSAFFILE", "Field_1") = "IDSAFFILE"
 					ISAFObject_Attributes = linkParams
 					
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.objErrorDescription
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
 					ISAFObject_Attributes = mErrorDescription
 					
 				' Cancel and async status are always False here and are never forwarded to the

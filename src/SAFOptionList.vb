@@ -23,7 +23,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Holds the last error text, returned through SAFAttrErrorNo. Only IsValid writes it.
+    ''' Holds the last error text, returned through SAFOA_IsValidErrorDescription. Only IsValid writes it.
     ''' </summary>
     Private mErrorDescription As String = ""
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
@@ -32,7 +32,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             ' when this already failed, and can overwrite the engine's error text.
             IsValid = mData.IsValid
             If IsValid = False Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFAttrErrorNo))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
             End If
             ' Records whose index begins with "SAF" after leading blanks are trimmed are built-in
             ' system records. Option Compare Text makes this test case-insensitive, so "saf..."
@@ -282,9 +282,8 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                 ' first dot. For example, "A.B.C" gets the object in field "A" and sets "B.C" on
                 ' it, and that object splits the rest in the same way.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' Marks the update as recursive so that nested changes are saved with this
-                    ' record. Nothing in this class clears the flag again.
-                    mData.Attributes(ISAFObjectAttributeEnum.SAFAttrupdRecursive) = True
+                    ' Marks the write as one by path. Nothing in this class clears the flag again.
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                     Dim pos As Integer = InStr(1, pIndex, ".")
                     Dim objStru As ISAFObject = mData.Field(Left(pIndex, pos - 1))
                     objStru.Field(Mid(pIndex, pos + 1)) = value
@@ -345,7 +344,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
         Get
             Dim params As ISAFParams
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFAttrDetailCollection
+                Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     ' The bounds are inclusive, so this gives 28 rows by 3 columns. Each row holds
                     ' a name, a field name and True, and all 28 rows use "BRAccInf". A new row
                     ' needs the bound raised to match.
@@ -435,13 +434,13 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     DetColl(27, 1) = "IDGRARTICLE"
                     DetColl(27, 2) = True
                     Attributes = DetColl
-                Case ISAFObjectAttributeEnum.SAFAttrClustered
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     params = mSAFConnect.Parent.newISAFParams
                     ' ID serves as both the clustered key and the primary key.
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.SAFAttrErrorNo
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Attributes = mErrorDescription
                 Case ISAFObjectAttributeEnum.SAFAttrCacheChilds
                     ' Child records are not cached, and deletes do not cascade to them.

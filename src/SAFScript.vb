@@ -30,9 +30,9 @@ Public Class SAFScript
     Private ReadOnly Property IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
             ' The engine's own checks run first, and its message is copied here so callers can
-            ' read it through saavErrorDescription on this object.
+            ' read it through SAFOA_IsValidErrorDescription on this object.
             If Not mData.IsValid Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.saavErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
                 Return False
             End If
             ' With no current record there is no Code to check, so the object counts as valid.
@@ -76,7 +76,7 @@ Public Class SAFScript
                 .FType = SAFDataType.adtLong
                 .Attributes(ISAFFieldAttributeEnum.saafAutoNumeric) = True
                 .Attributes(ISAFFieldAttributeEnum.saafCaption) = True
-                ' ID is both the primary and the clustered key; see saavClusteredIndex in
+                ' ID is both the primary and the clustered key; see SAFOA_ClusterSettings in
                 ' Attributes.
                 .IndexType = IndexTypeEnum.idxPrimary
             End With
@@ -330,8 +330,8 @@ Public Class SAFScript
                 ' the member is "Owner" and the field is "Name". Only the first dot splits, so
                 ' "A.B.C" sends "B.C" to member A.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' Member editing is switched on before the member's field is written.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.saavTraverseMemberEdit, True)
+                    ' Writing by path is switched on before the member's field is written.
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                     Dim ipos As Integer = InStr(1, pIndex, ".")
                     Dim sobj As ISAFObject = mData.Field(Left(pIndex, ipos - 1))
                     sobj.Field(Mid(pIndex, ipos + 1)) = value
@@ -395,7 +395,7 @@ Public Class SAFScript
             ' The cases below are answered by this object itself. Any other attribute is passed to
             ' the engine.
             Select Case index
-                Case ISAFObjectAttributeEnum.saavClusteredIndex
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     ' Index names and fields here must stay in step with the IndexType settings in
                     ' InitFields.
                     Dim params As Mellaria.SAF.SAFParamsTypeLib.ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -406,13 +406,13 @@ Public Class SAFScript
                     ParamsValue(params, "U_SAFScript_CODE", "Unique") = True
                     ParamsValue(params, "U_SAFScript_CODE", "Field_1") = "CODE"
                     Return params
-                Case ISAFObjectAttributeEnum.saavIDRepository
+                Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     ' One row with three columns: a name, an ID column name and a flag.
                     Dim IDs(0, 2) As Object
                     IDs(0, 0) = "GRReport" : IDs(0, 1) = "IDSAFSCRIPT"
                     IDs(0, 2) = True
                     Return IDs
-                Case ISAFObjectAttributeEnum.saavErrorDescription
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saavIsNull
                     Return False

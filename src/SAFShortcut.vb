@@ -505,7 +505,7 @@ Public Class SAFShortcut
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 ' The flag is set before the link field is read and stays set after the write.
-                mData.Attributes(ISAFObjectAttributeEnum.AttrReturnLinkedID) = True
+                mData.Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                 Dim i As Integer
                 i = InStr(1, pIndex, ".")
 
@@ -564,9 +564,9 @@ Public Class SAFShortcut
             Dim res As Boolean
             res = mData.IsValid
             If Not res Then
-                ' The failure text is copied here so a later read of AttrError returns it from
+                ' The failure text is copied here so a later read of SAFOA_IsValidErrorDescription returns it from
                 ' this object rather than from mData.
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.AttrError))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
                 Return False
             End If
             ' A failed check has already returned above. At EOF the result is True, the same value
@@ -590,7 +590,7 @@ Public Class SAFShortcut
             Select Case index
                 ' Each index entry names its single column under "Field_1". Only the listed ID
                 ' columns get a named index here.
-                Case ISAFObjectAttributeEnum.AttrClusters
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     Dim cluster As sParams
                     cluster = mSAFConnect.Parent.newISAFParams()
                     cluster.Value("Clustered") = "ID"
@@ -607,20 +607,20 @@ Public Class SAFShortcut
                     cluster.Value("I_SAFShortcut_IDSEQUENCE", "Field_1") = "IDSEQUENCE"
                     cluster.Value("I_SAFShortcut_IDINDATA", "Field_1") = "IDINDATA"
                     Return cluster
-                Case ISAFObjectAttributeEnum.AttrMnemInfo
+                Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     ' Two rows, one per dependent table, with three columns each: table name, the
                     ' column in that table that holds this record's ID, and a Boolean flag. ReDim
                     ' (1, 2) gives indexes 0 to 1 by 0 to 2.
-                    Dim mnemInfo As Object(,)
-                    ReDim mnemInfo(1, 2)
-                    mnemInfo(0, 0) = "SAFNote"
-                    mnemInfo(0, 1) = "IDSAFSHORTCUT"
-                    mnemInfo(0, 2) = False
-                    mnemInfo(1, 0) = "SAFUDefault"
-                    mnemInfo(1, 1) = "IDSAFSHORTCUT"
-                    mnemInfo(1, 2) = False
-                    Return mnemInfo
-                Case ISAFObjectAttributeEnum.AttrError
+                    Dim dependents As Object(,)
+                    ReDim dependents(1, 2)
+                    dependents(0, 0) = "SAFNote"
+                    dependents(0, 1) = "IDSAFSHORTCUT"
+                    dependents(0, 2) = False
+                    dependents(1, 0) = "SAFUDefault"
+                    dependents(1, 1) = "IDSAFSHORTCUT"
+                    dependents(1, 2) = False
+                    Return dependents
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return (mErrorDescription)
                 ' The answers below are fixed here and never read from mData. All attributes not
                 ' listed fall through to mData.

@@ -435,9 +435,9 @@ Imports Mellaria.SAF.ServFunctions
                 ' split is made only at the first dot, so "A.B.C" passes "B.C" on to the object
                 ' read from field "A".
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' These engine attributes are switched on before the linked field is read, so
-                    ' they are already in effect when the linked object is fetched and written.
-                    mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_FieldData Or SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_WriteData Or SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_All) = True
+                    ' This engine attribute is switched on before the linked field is read, so
+                    ' it is already in effect when the linked object is fetched and written.
+                    mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                     Dim lPos As Integer = InStr(1, pIndex, ".")
                     Dim lValue As SAFTYPELIBNET.ISAFObject
                     ' If the text before the dot names a field that holds no object, lValue is
@@ -502,7 +502,7 @@ Imports Mellaria.SAF.ServFunctions
             lRet = mData.IsValid()
 
             If lRet = False Then
-                mErrorDescription = mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_ErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Return False
             End If
 
@@ -526,11 +526,9 @@ Imports Mellaria.SAF.ServFunctions
     Private Property Attributes(ByVal index As SAFTYPELIBNET.ISAFObjectAttributeEnum) As Object Implements SAFTYPELIBNET.ISAFObject.Attributes
         Get
             Select Case index
-                ' This case matches only when index equals the sum of all three enum values, not
-                ' any one of them. It returns the primary and clustered index on ID plus secondary
-                ' indexes on PARENT and IDSAFTREE. Those names must stay in step with the field
-                ' names set in InitFields.
-                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_RelatedClustered + SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_ClusterName + SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_PrimaryName
+                ' The primary and clustered index on ID plus secondary indexes on PARENT and
+                ' IDSAFTREE. Those names must stay in step with the field names set in InitFields.
+                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     '
                     ' Se definen los indices "Related", "Clustered" y "Primary" para hacer más eficiente la consulta para la
                     ' estructura del arbol. Util tambien para un userview del arbol.
@@ -545,7 +543,7 @@ Imports Mellaria.SAF.ServFunctions
                 ' dependent object's name, the field in that object that points back to this
                 ' record's ID, and a False flag. The three rows mirror the three link fields
                 ' declared in InitFields.
-                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_DependentObjects
+                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     Dim lRet(2, 2) As Object
                     lRet(0, 0) = "SAFShortcut"
                     lRet(0, 1) = "IDSAFTREE"
@@ -557,7 +555,7 @@ Imports Mellaria.SAF.ServFunctions
                     lRet(2, 1) = "IDSAFTREE"
                     lRet(2, 2) = False
                     Return lRet
-                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.ISAFAttribute_ErrorDescription
+                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return mErrorDescription
                 ' From here on the answers are fixed in this class and never read from the engine.
                 ' Any index not listed falls through to the engine.

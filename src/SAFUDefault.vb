@@ -458,9 +458,9 @@ Public Class SAFUDefault
                 ' A dotted name writes through a linked object. "FIRST.LAYOUT" splits at the first
                 ' dot only, reads the FIRST link from mData and sets LAYOUT on that object.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' The link-change attribute is set on mData before the linked object is
+                    ' The path attribute is set on mData before the linked object is
                     ' written.
-                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttrLinkChange, True)
+                    mData.let_Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                     Dim dotPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim oItem As SAFTypeLibNET.ISAFObject
                     oItem = mData.Field(Left(pIndex, dotPos - 1))
@@ -523,7 +523,7 @@ Public Class SAFUDefault
             If Not res Then
                 ' The framework's error text is cached here because the ErrDescription attribute
                 ' getter returns this copy, not mData's.
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjAttrErrDescription)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Return False
             End If
 
@@ -552,7 +552,7 @@ Public Class SAFUDefault
     Private Property ISAFObject_Attributes(index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.SAFObjAttrClustered
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     Dim res As SAFParamsTypeLib.ISAFParams
                     res = mSAFConnect.Parent.newISAFParams
                     ' The clustered and primary access path is the ID key.
@@ -574,16 +574,16 @@ Public Class SAFUDefault
                     ParamsValue(res, "I_SAFUDefault_IDFIRST", "Field_1") = "IDFIRST"
                     Return res
 
-                Case ISAFObjectAttributeEnum.SAFObjAttrStringFields
+                Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     ' Dims (0, 2) give one row with three columns, holding an object name, a field
                     ' name and a flag.
-                    Dim setAssoc(0, 2) As Object
-                    setAssoc(0, 0) = "SAFUDefault"
-                    setAssoc(0, 1) = "IDFIRST"
-                    setAssoc(0, 2) = False
-                    Return setAssoc
+                    Dim dependents(0, 2) As Object
+                    dependents(0, 0) = "SAFUDefault"
+                    dependents(0, 1) = "IDFIRST"
+                    dependents(0, 2) = False
+                    Return dependents
 
-                Case ISAFObjectAttributeEnum.SAFObjAttrErrDescription
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.SAFObjAttrIsLinked

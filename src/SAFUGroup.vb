@@ -221,7 +221,7 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 ' Field access through linked objects is switched on here and left on afterwards.
-                mData.let_Attributes(ISAFObjectAttributeEnum.AccessFieldObjects, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                 Dim pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 foreignObj = mData.Field(Left(pIndex, pos - 1))
                 foreignObj.Field(Mid(pIndex, pos + 1)) = Value
@@ -272,12 +272,12 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
 
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            ' On failure the engine's error text is kept so Attributes(LastError) can report it.
+            ' On failure the engine's error text is kept so Attributes(SAFOA_IsValidErrorDescription) can report it.
             Dim res As Boolean = mData.IsValid
             If Not res Then
-                ' mErrorDescription is only written here and is never cleared, so LastError keeps
+                ' mErrorDescription is only written here and is never cleared, so SAFOA_IsValidErrorDescription keeps
                 ' the last failure text until another failure replaces it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.LastError)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -303,14 +303,14 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
             Select Case index
                 ' Index hints: ID is clustered and primary, and IDGROUP and IDGROUPMEMBER each get
                 ' a single-field index. Keep these in step with the fields in InitFields.
-                Case ISAFObjectAttributeEnum.DefaultRequery
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
                     SAFServFunctions.ParamsValue(params, "I_SAFUGroup_IDGROUP", "Field_1") = "IDGROUP"
                     SAFServFunctions.ParamsValue(params, "I_SAFUGroup_IDGROUPMEMBER", "Field_1") = "IDGROUPMEMBER"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.LastError
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Attributes = mErrorDescription
                 ' IsDirty and IsNew always report False and Read always reports True, whatever the
                 ' engine's state.

@@ -345,9 +345,9 @@ Public Class SAFURights
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' The Recordset attribute is switched on before the linked object is read from
+                ' The path attribute is switched on before the linked object is read from
                 ' the field.
-                mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttribute_Recordset) = True
+                mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_LetFieldByPath) = True
                 Dim vPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 DirectCast(mData.Field(Left(pIndex, vPos - 1)), ISAFObject).Field(Mid(pIndex, vPos + 1)) = Value
             Else
@@ -402,7 +402,7 @@ Public Class SAFURights
             ' A failed check copies the data layer's error text here, so the ErrorDescription
             ' attribute can report it later.
             If ISAFObject_IsValid = False Then
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttribute_ErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ISAFObject_IsValid = True
@@ -426,7 +426,7 @@ Public Class SAFURights
                 ' Index definitions come from this class, not from the data layer. The
                 ' clustered and primary index is on ID, plus a normal index on IDSAFUSER,
                 ' matching the field definitions in InitFields.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttribute_ListIndexes
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     Dim vIndexes As ISAFParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(vIndexes, "Clustered") = "ID"
                     ParamsValue(vIndexes, "Primary") = "ID"
@@ -435,7 +435,7 @@ Public Class SAFURights
 
                 ' Returns the text saved by the last failed IsValid check, not the data
                 ' layer's current error.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectAttribute_ErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
                 ' These three attributes are fixed by this class regardless of mData. Every

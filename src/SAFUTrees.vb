@@ -276,9 +276,9 @@ Public Class SAFUTrees
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                ' A dotted name writes into a linked record. Creation of linked objects is
+                ' A dotted name writes into a linked record. Writing by path is
                 ' switched on first, and it stays on after this call.
-                mData.let_Attributes(ISAFObjectAttributeEnum.safObjCreateLinked, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                 Dim dotPos As Integer
                 dotPos = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim obj As ISAFObject
@@ -333,9 +333,9 @@ Public Class SAFUTrees
             Dim res As Boolean
             res = mData.IsValid
             If Not res Then
-                ' The error text is copied so that Attributes(safObjErrDescription) can return it.
+                ' The error text is copied so that Attributes(SAFOA_IsValidErrorDescription) can return it.
                 ' It keeps the last failure's text until the next failure overwrites it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.safObjErrDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -360,7 +360,7 @@ Public Class SAFUTrees
         Get
             Dim params As ISAFParams
             Select Case index
-                Case ISAFObjectAttributeEnum.safObjClustered
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     params = mSAFConnect.Parent.newISAFParams
                     ' This describes the physical layout: ID is both the clustered and the primary
                     ' key. The two named indexes cover the foreign-key fields declared in
@@ -370,7 +370,7 @@ Public Class SAFUTrees
                     SAFServFunctions.ParamsValue(params, "I_SAFUTrees_IDSAFUSER", "Field_1") = "IDSAFUSER"
                     SAFServFunctions.ParamsValue(params, "I_SAFUTrees_IDSAFTREE", "Field_1") = "IDSAFTREE"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.safObjErrDescription
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.safObjDeleteStructural
                     Return False

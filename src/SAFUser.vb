@@ -526,9 +526,9 @@ Public Class SAFUser
                 ' "A.B.C", the linked object A receives "B.C". The dotted path is taken only for
                 ' value or string assignments.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' The programming attribute is switched on before the linked object is
+                    ' The path attribute is switched on before the linked object is
                     ' reached. Nothing here switches it off afterwards.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFOBJECT_PROGRAMMING, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                     Dim i As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim obj As ISAFObject
                     obj = mData.Field(Left(pIndex, i - 1))
@@ -597,7 +597,7 @@ Public Class SAFUser
                 ' Builds the key and index layout. ID is both the clustered and the primary key,
                 ' and a named index covers IDPARTNER. Keep this in step with the IndexType
                 ' settings in InitFields.
-                Case ISAFObjectAttributeEnum.SAFOBJECT_DEFQUERY
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     'Write all link queries here
                     Dim mRet As ISAFParams = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(mRet, "Clustered") = "ID"
@@ -608,7 +608,7 @@ Public Class SAFUser
                 ' 3-column array. An object can appear more than once with different columns:
                 ' SAFNote by IDSAFUSER and IDCREATOR, and SAFUGroup by IDGROUP and IDGROUPMEMBER.
                 ' Any new object that stores a user ID needs its own row here.
-                Case ISAFObjectAttributeEnum.SAFOBJECT_DEPENDS
+                Case ISAFObjectAttributeEnum.SAFOA_DependentObjects
                     'Write all structures that must be cleared after deleting some
                     'record from this file
                     Dim mRet(,) As Object = {{"CPMovement", "IDSAFUSER", False}, _
@@ -718,7 +718,7 @@ Public Class SAFUser
                                              {"VPIMadeOutVoucher", "IDSAFUSER", False}}
 
                     Attributes = mRet
-                Case ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Attributes = mErrorDescription
                 Case ISAFObjectAttributeEnum.SAFOBJECT_CLASS
                     Attributes = False

@@ -259,7 +259,7 @@ Public Class SAFUserOption
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                 'this is a multistringfield
-                mData.let_Attributes(ISAFObjectAttributeEnum.saUpdateMemberCollection, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                 Dim vPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 Dim nestedObj As ISAFObject = mData.Field(Left(pIndex, vPos - 1))
                 nestedObj.Field(Mid(pIndex, vPos + 1)) = value
@@ -306,10 +306,10 @@ Public Class SAFUserOption
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ISAFObject_IsValid = mData.IsValid
-            ' Keeps the generic object's error text so the saErrorDescription attribute can return
+            ' Keeps the generic object's error text so the SAFOA_IsValidErrorDescription attribute can return
             ' it after the check.
             If Not ISAFObject_IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.saErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
                 Exit Property
             End If
             If mData.EOF Then
@@ -330,7 +330,7 @@ Public Class SAFUserOption
         Get
             'custom attributes
             Select Case index
-                Case ISAFObjectAttributeEnum.saDefaultIndexFields
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams
                     ' The clustered and primary index both use ID. NAME, CATEGORY and IDSAFUSER
@@ -343,7 +343,7 @@ Public Class SAFUserOption
 
                     ISAFObject_Attributes = params
                     Exit Property
-                Case ISAFObjectAttributeEnum.saErrorDescription
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
                 Case ISAFObjectAttributeEnum.saInlineEdit
@@ -408,7 +408,7 @@ Public Class SAFUserOption
         End Set
     End Property
     Public Sub New()
-        ' Starts empty so saErrorDescription returns an empty string, not Nothing, before any
+        ' Starts empty so SAFOA_IsValidErrorDescription returns an empty string, not Nothing, before any
         ' failed validity check.
         mErrorDescription = ""
     End Sub

@@ -31,7 +31,7 @@ Public Class SAFWidget
             ' OrElse tests DBNull first, so CStr never sees a null Code.
             If (IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "") Then
                 ' The two translated texts are joined with no separator. The result is read back
-                ' through the SAFObjectError attribute.
+                ' through the SAFOA_IsValidErrorDescription attribute.
                 mErrorDescription = mSAFConnect.Parent.Translate("Code") & mSAFConnect.Parent.Translate("Err_MustHaveAValue")
                 Return False
             End If
@@ -304,9 +304,9 @@ Public Class SAFWidget
                 ' 8, the child field is "Address" and "City.Name" goes to that child, which
                 ' handles any further dots.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' The recurse-forward attribute is set on the backing object before the
+                    ' The path attribute is set on the backing object before the
                     ' child's field is written.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectRecurseForward, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFOA_LetFieldByPath, True)
                     Dim index As Integer = InStr(1, pIndex, ".")
                     Dim child As ISAFObject = mData.Field(Left(pIndex, index - 1))
                     child.Field(Mid(pIndex, index + 1)) = value
@@ -371,7 +371,7 @@ Public Class SAFWidget
             Select Case index
                 ' The indexes declared here match the IndexType settings in InitFields: a
                 ' clustered primary index on ID and unique indexes on DXCODE and CODE.
-                Case ISAFObjectAttributeEnum.SAFObjectIndexes
+                Case ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     params = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(params, "Clustered") = "ID"
                     SAFServFunctions.ParamsValue(params, "Primary") = "ID"
@@ -380,7 +380,7 @@ Public Class SAFWidget
                     SAFServFunctions.ParamsValue(params, "U_SAFWidget_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_SAFWidget_CODE", "Field_1") = "CODE"
                     Return params
-                Case ISAFObjectAttributeEnum.SAFObjectError
+                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
                     Return mErrorDescription
                 ' New and modified always read False and read-only always reads True, whatever the
                 ' backing object holds.

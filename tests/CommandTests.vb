@@ -27,7 +27,7 @@ Public Class CommandTests
             Dim vWidget As ISAFObject = vDb.Server.NewObject("SAFWidget")
             vWidget.AddNew()
             Assert.False(vWidget.IsValid)
-            Assert.Equal("Kood peab olema täidetud", CStr(vWidget.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("Kood peab olema täidetud", CStr(vWidget.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
         End Using
     End Sub
 

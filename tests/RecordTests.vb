@@ -93,14 +93,14 @@ Public Class RecordTests
             vForm.AddNew()
             vForm.Field("NAME") = "no code"
             Assert.False(vForm.IsValid)
-            Assert.Equal("CodeErr_MustHaveAValue", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("CodeErr_MustHaveAValue", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
 
             vDb.Add("SAFForms", "CODE", "SAFMain")
             vForm = vDb.Server.NewObject("SAFForms")
             vForm.Init()
             vForm.Field("NAME") = "changed"
             Assert.False(vForm.IsValid)
-            Assert.Equal("Err_SysRecordChange", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("Err_SysRecordChange", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
             vForm.CancelUpdate()
             Dim vError As Exception = Assert.ThrowsAny(Of Exception)(Function() vForm.Delete())
             Assert.Equal("Err_SysRecordDelete", vError.Message)
@@ -140,7 +140,7 @@ Public Class RecordTests
             Dim vObject As ISAFObject = vDb.Server.NewObject(pType)
             vObject.AddNew()
             Assert.False(vObject.IsValid)
-            Assert.Equal("CodeErr_MustHaveAValue", CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("CodeErr_MustHaveAValue", CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
 
             vDb.Add(pType, "CODE", "C1", "SYS_FLAGS", &H105)
             vObject.Init()
@@ -184,7 +184,7 @@ Public Class RecordTests
             vFile.Init()
             vFile.Field("FILEGUID") = ""
             Assert.False(vFile.IsValid)
-            Assert.Equal("FileGUIDErr_MustHaveAValue", CStr(vFile.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("FileGUIDErr_MustHaveAValue", CStr(vFile.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
         End Using
     End Sub
 
@@ -195,7 +195,7 @@ Public Class RecordTests
             vOption.AddNew()
             vOption.Field("SAFINDEX") = " safDocNo"
             Assert.False(vOption.IsValid)
-            Assert.Equal("Err_SysRecordChange", CStr(vOption.Attributes(ISAFObjectAttributeEnum.SAFOBJECT_ERRORDESCRIPTION)))
+            Assert.Equal("Err_SysRecordChange", CStr(vOption.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
             vDb.Server.Attributes(SAFServerAttributeEnum.SysDiagnostic) = True
             Assert.True(vOption.IsValid)
         End Using
@@ -228,30 +228,29 @@ Public Class RecordTests
     End Sub
 
     <Theory>
-    <InlineData("GRFilter", "kSAFClusteredIndex")>
-    <InlineData("SAFActionLog", "SAFOA_ClusterSettings")>
-    <InlineData("SAFCheckDelete", "SAFOAstruct")>
-    <InlineData("SAFDay", "SAFObjectSimulateStruct")>
-    <InlineData("SAFFile", "soaClusteredIndexInfo")>
-    <InlineData("SAFForms", "ISAFObjectAttributeEnum_lanSearch")>
-    <InlineData("SAFLanguage", "SAFValueList")>
-    <InlineData("SAFNote", "sfaClusterPrimary")>
-    <InlineData("SAFNoteRow", "objLinkObjectParams")>
-    <InlineData("SAFOptionList", "SAFAttrClustered")>
-    <InlineData("SAFScript", "saavClusteredIndex")>
-    <InlineData("SAFShortcut", "AttrClusters")>
-    <InlineData("SAFTree", "ISAFAttribute_RelatedClustered,ISAFAttribute_ClusterName,ISAFAttribute_PrimaryName")>
-    <InlineData("SAFUDefault", "SAFObjAttrClustered")>
-    <InlineData("SAFUGroup", "DefaultRequery")>
-    <InlineData("SAFURights", "SAFObjectAttribute_ListIndexes")>
-    <InlineData("SAFUTrees", "safObjClustered")>
-    <InlineData("SAFUser", "SAFOBJECT_DEFQUERY")>
-    <InlineData("SAFUserOption", "saDefaultIndexFields")>
-    <InlineData("SAFWidget", "SAFObjectIndexes")>
-    Public Sub EachClassAnswersItsIndexLayout(ByVal pType As String, ByVal pAttribute As String)
+    <InlineData("GRFilter")>
+    <InlineData("SAFActionLog")>
+    <InlineData("SAFCheckDelete")>
+    <InlineData("SAFDay")>
+    <InlineData("SAFFile")>
+    <InlineData("SAFForms")>
+    <InlineData("SAFLanguage")>
+    <InlineData("SAFNote")>
+    <InlineData("SAFNoteRow")>
+    <InlineData("SAFOptionList")>
+    <InlineData("SAFScript")>
+    <InlineData("SAFShortcut")>
+    <InlineData("SAFTree")>
+    <InlineData("SAFUDefault")>
+    <InlineData("SAFUGroup")>
+    <InlineData("SAFURights")>
+    <InlineData("SAFUTrees")>
+    <InlineData("SAFUser")>
+    <InlineData("SAFUserOption")>
+    <InlineData("SAFWidget")>
+    Public Sub EachClassAnswersItsIndexLayout(ByVal pType As String)
         Using vDb As New TestDb
-            Dim vIndex As Integer = pAttribute.Split(","c).Sum(Function(n) CInt([Enum].Parse(GetType(ISAFObjectAttributeEnum), n)))
-            Dim vLayout As ISAFParams = vDb.Server.NewObject(pType).Attributes(CType(vIndex, ISAFObjectAttributeEnum))
+            Dim vLayout As ISAFParams = vDb.Server.NewObject(pType).Attributes(ISAFObjectAttributeEnum.SAFOA_ClusterSettings)
             Assert.Equal("ID", CStr(vLayout.Value("Primary")))
         End Using
     End Sub
@@ -259,11 +258,11 @@ Public Class RecordTests
     <Fact>
     Public Sub ClassesAnswerTheirDependencyLists()
         Using vDb As New TestDb
-            Dim vDepends(,) As Object = vDb.Server.NewObject("SAFUser").Attributes(ISAFObjectAttributeEnum.SAFOBJECT_DEPENDS)
+            Dim vDepends(,) As Object = vDb.Server.NewObject("SAFUser").Attributes(ISAFObjectAttributeEnum.SAFOA_DependentObjects)
             Assert.Equal({"SAFUGroup", "IDGROUPMEMBER", True}, {vDepends(79, 0), vDepends(79, 1), vDepends(79, 2)})
-            Dim vCascade(,) As Object = vDb.Server.NewObject("SAFForms").Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanCascade)
+            Dim vCascade(,) As Object = vDb.Server.NewObject("SAFForms").Attributes(ISAFObjectAttributeEnum.SAFOA_DependentObjects)
             Assert.Equal("SAFUDefault", CStr(vCascade(2, 0)))
-            Dim vTree(,) As Object = vDb.Server.NewObject("SAFTree").Attributes(ISAFObjectAttributeEnum.ISAFAttribute_DependentObjects)
+            Dim vTree(,) As Object = vDb.Server.NewObject("SAFTree").Attributes(ISAFObjectAttributeEnum.SAFOA_DependentObjects)
             Assert.Equal("SAFUTrees", CStr(vTree(1, 0)))
         End Using
     End Sub
