@@ -282,7 +282,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 		Requery = mData.Requery(pMemberQuery, pDeep, pLocalQuery)
 	End Function
 
-	Private Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFD_UpDown) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
 		Find = mData.Find(pFind, pDirection)
 	End Function
 

@@ -224,7 +224,7 @@ Imports System.Runtime.InteropServices
 		Return mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFD_UpDown) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
 		Return mData.Find(vFind, direction)
 	End Function
 

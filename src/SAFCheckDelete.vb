@@ -1512,7 +1512,7 @@ Public Class SAFCheckDelete
     End Function
 
     Private Function ISAFObject_Find(ByVal vFind As String, _
-                            Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+                            Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
 
     End Function

@@ -233,7 +233,7 @@ Public Class SAFDay
 
 
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = 0) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 

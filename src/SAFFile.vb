@@ -276,7 +276,7 @@ Public Class SAFFile
 		Requery = mData.Requery(memberQuery, deep, localQuery)
 	End Function
 
-	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.fndNextLine) As Boolean Implements ISAFObject.Find
+	Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
 		Find = mData.Find(vFind, direction)
 	End Function
 

@@ -534,7 +534,7 @@ Private Function ISAFObject_Requery(Optional ByVal memberQuery As Boolean = True
 
 End Function
 
-Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDirectionEnum_fndFirst) As Boolean Implements ISAFObject.Find
+Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
 
 
     Return mData.Find(vFind, direction)

@@ -473,7 +473,7 @@ CatchErr:
         SAFTypeLibNET_ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function SAFTypeLibNET_ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.eFindUp) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function SAFTypeLibNET_ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFTypeLibNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         SAFTypeLibNET_ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 

@@ -393,7 +393,7 @@ Imports Mellaria.SAF.ServFunctions
     Private Function Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements SAFTYPELIBNET.ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function IsafObject_Find(vFind As String, Optional direction As SAFTYPELIBNET.SAFFindDirectionEnum = SAFTYPELIBNET.SAFFindDirectionEnum.SAFFindBeginning) As Boolean Implements SAFTYPELIBNET.ISAFObject.Find
+    Private Function IsafObject_Find(vFind As String, Optional direction As SAFTYPELIBNET.SAFFindDirectionEnum = SAFTYPELIBNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTYPELIBNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 

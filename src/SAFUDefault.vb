@@ -415,7 +415,7 @@ Public Class SAFUDefault
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindNoDirection) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
+    Private Function ISAFObject_Find(vFind As String, Optional ByVal direction As SAFTypeLibNET.SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTypeLibNET.ISAFObject.Find
         ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 

@@ -479,7 +479,7 @@ Public Class SAFUser
     ''' When direction is left out, VB turns Nothing for an enum into 0, and that value is passed
     ''' on.
     ''' </summary>
-    Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = Nothing) As Boolean Implements ISAFObject.Find
+    Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 

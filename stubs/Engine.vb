@@ -288,7 +288,7 @@ Namespace Mellaria.SAF.SAFHost
         End Property
 
         ''' <summary>From the current record on, the first whose ID the condition selects.</summary>
-        Public Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFD_UpDown) As Boolean Implements ISAFObject.Find
+        Public Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements ISAFObject.Find
             Dim vIDs As New HashSet(Of Object)(mConnect.Read("SELECT ID FROM " & Source & " WHERE " & pFind).Select(Function(r) r("ID")))
             For i As Integer = Math.Max(mPos, 0) To mRows.Count - 1
                 If vIDs.Contains(mRows(i)("ID")) Then Return MoveTo(i)

@@ -32,7 +32,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         Function PrevRec() As Boolean
         Function NextRec() As Boolean
         Function Requery(Optional ByVal pMemberQuery As Boolean = True, Optional ByVal pDeep As Boolean = False, Optional ByVal pLocalQuery As Boolean = False) As Boolean
-        Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFD_UpDown) As Boolean
+        Function Find(ByVal pFind As String, Optional ByVal pDirection As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindFirst) As Boolean
         Function ChangeStructure(ByVal pFields As ISAFFields) As Boolean
         Function GetRows(Optional ByVal pRows As Integer = -1, Optional ByVal pStart As Object = Nothing, Optional ByVal pFields As Object = Nothing, Optional ByVal pIncludeBookmarks As Boolean = True) As Object
     End Interface

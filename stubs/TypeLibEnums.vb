@@ -254,23 +254,8 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         SQLExecuteNormal = 9
     End Enum
 
-    ''' <summary>Every member is a default that some class gives Find, so all equal the
-    ''' interface's default.</summary>
     Public Enum SAFFindDirectionEnum
-        AnyWhere = 0
-        eFindUp = 0
-        fndNextLine = 0
-        kSAFFindFromPrincipio = 0
-        saafFindAny = 0
-        SAFFD_UpDown = 0
-        SAFFindBeginning = 0
-        SAFFindDirectionEnum_fndFirst = 0
-        SAFFindDirectionFirst = 0
-        safFindFirst = 0
-        SAFFindNoDirection = 0
-        SAFFindStartAtEndWithEOF = 0
-        SAFFind_First = 0
-        saFindForward = 0
+        SAFFindFirst = 0
     End Enum
 
     Public Enum enuSAFNotifies
