@@ -57,7 +57,7 @@ Public Class SAFDay
 
                 ' The table must be emptied first because SAFDATE has a unique index, and
                 ' reinserting an existing day would collide.
-                mSAFConnect.ExecuteSQL("DELETE FROM SAFDay", SAFTypeLibNET.SQLExecuteEnum.SAFExecuteDefault)
+                mSAFConnect.ExecuteSQL("DELETE FROM SAFDay", SAFTypeLibNET.SQLExecuteEnum.SQLExecuteNormal)
                 i = 32874 '01-01-1990
                 ' OLE Automation serials from 32874 to 54789, both ends included, give 21916 rows,
                 ' one per calendar day.
@@ -70,7 +70,7 @@ Public Class SAFDay
                     mSAFConnect.ExecuteSQL("INSERT INTO SAFDay " & "([SAFDate], [WeekNum], [CWeekDay]) " & "VALUES (" & _
                         SAFServFunctions.SQLDate(i, False, True) & ", " & _
                         CStr(DatePart(DateInterval.WeekOfYear, Date.FromOADate(i), FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)) & ", " & _
-                        Weekday(Date.FromOADate(i), FirstDayOfWeek.Monday) & ")", SAFTypeLibNET.SQLExecuteEnum.SAFExecuteNoResults)
+                        Weekday(Date.FromOADate(i), FirstDayOfWeek.Monday) & ")", SAFTypeLibNET.SQLExecuteEnum.SQLExecuteNormal)
 
                     ' The test uses the date serial, not a row counter, so it fires on every
                     ' serial divisible by 100, about once per 100 inserts.

@@ -54,11 +54,11 @@ Public Class SAFFile
 
 			' The index on FileGUID is dropped first because SQL Server will not alter a
 			' column that an index depends on.
-			mSAFConnect.ExecuteSQL("IF EXISTS (SELECT *  FROM sys.indexes  WHERE name='I_SAFFile_FILEGUID' AND object_id = OBJECT_ID('dbo.SAFFile')) DROP INDEX I_SAFFile_FILEGUID ON dbo.SAFFile", SQLExecuteEnum.sqlExecuteNoRecords)
+			mSAFConnect.ExecuteSQL("IF EXISTS (SELECT *  FROM sys.indexes  WHERE name='I_SAFFile_FILEGUID' AND object_id = OBJECT_ID('dbo.SAFFile')) DROP INDEX I_SAFFile_FILEGUID ON dbo.SAFFile", SQLExecuteEnum.SQLExecuteNormal)
 			' Empty GUIDs are filled before the column becomes NOT NULL. Otherwise the ALTER
 			' fails on existing null rows.
-			mSAFConnect.ExecuteSQL("update dbo.SAFFile set FileGUID=newid() where FileGUID is null", SQLExecuteEnum.sqlExecuteNoRecords)
-			mSAFConnect.ExecuteSQL("ALTER TABLE dbo.SAFFile ALTER COLUMN FileGUID uniqueidentifier NOT NULL", SQLExecuteEnum.sqlExecuteNoRecords)
+			mSAFConnect.ExecuteSQL("update dbo.SAFFile set FileGUID=newid() where FileGUID is null", SQLExecuteEnum.SQLExecuteNormal)
+			mSAFConnect.ExecuteSQL("ALTER TABLE dbo.SAFFile ALTER COLUMN FileGUID uniqueidentifier NOT NULL", SQLExecuteEnum.SQLExecuteNormal)
 
 		End If
 		' The shared table update runs on every call, whether or not the one-time change above

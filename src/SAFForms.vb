@@ -40,7 +40,7 @@ Private Sub OnDelete()
 
     ' This runs before mData.Delete in ISAFObject_Delete, so the SAFUDefault rows are gone even if
     ' the record delete then fails. The raise above stops both steps.
-    mSAFConnect.ExecuteSQL("DELETE FROM SAFUDefault WHERE IDSAFForms=" & CLng(mData.Field("ID")), SQLExecuteEnum.SQLExecuteEnum_conExecForward)
+    mSAFConnect.ExecuteSQL("DELETE FROM SAFUDefault WHERE IDSAFForms=" & CLng(mData.Field("ID")), SQLExecuteEnum.SQLExecuteNormal)
 End Sub
 
 Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
@@ -130,7 +130,7 @@ Private Function UpdateTableStruc(ByRef params As SAFParamsTypeLib.ISAFParams)
         If LastStrucChange < 44162 Then
             ' This delete runs before the generic structure update below, not after it. The
             ' threshold is compared with the stored LastStrucChange value as it stands.
-            mSAFConnect.ExecuteSQL("delete from SAFForms where [Type]=4", SQLExecuteEnum.SQLExecuteEnum_conExecType_AC)
+            mSAFConnect.ExecuteSQL("delete from SAFForms where [Type]=4", SQLExecuteEnum.SQLExecuteNormal)
         End If
     End If
 

@@ -48,7 +48,7 @@ Public Class SAFNote
         Dim pID As Integer
 1:      pID = ParamsValue(pParams, "ID", 1)
 2:      If pID = 0 Then Exit Function
-3:      mSAFConnect.ExecuteSQL("UPDATE N  SET Status=N'F', EndDate=" & SQLDate(Today) & " from SAFNote N WHERE N.ID=" & pID & " AND N.Type<>'1' AND (SELECT COUNT(*) FROM SAFNoteRow X WHERE N.ID=X.IDSAFNote AND X.Status<>'F')=0", SAFTypeLibNET.SQLExecuteEnum.eDontUpdateStatus)
+3:      mSAFConnect.ExecuteSQL("UPDATE N  SET Status=N'F', EndDate=" & SQLDate(Today) & " from SAFNote N WHERE N.ID=" & pID & " AND N.Type<>'1' AND (SELECT COUNT(*) FROM SAFNoteRow X WHERE N.ID=X.IDSAFNote AND X.Status<>'F')=0", SAFTypeLibNET.SQLExecuteEnum.SQLExecuteNormal)
 4:      ParamsValue(pParams, "ReturnID") = pID
 
 ' This label is reached both after success and after an error. Neither path assigns the return

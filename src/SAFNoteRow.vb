@@ -37,7 +37,7 @@ Imports Mellaria.SAF.ServFunctions
 2:		If mSAFNoteRow Then
 			
 			'update the associated SAFNote...
-3:			mSAFConnect.ExecuteSQL("UPDATE N " & " SET Status=N'F'" & ", EndDate=" & SAFServFunctions.SQLDate(Today, False, False) & " from SAFNote N, SAFNoteRow R WHERE N.ID=R.IDSAFNote AND R.ID=" & mSAFNoteRow & " AND N.Type<>'1' AND (SELECT COUNT(*) FROM SAFNoteRow X WHERE N.ID=X.IDSAFNote AND X.Status<>'F')=0", SQLExecuteEnum.sqlAsync)
+3:			mSAFConnect.ExecuteSQL("UPDATE N " & " SET Status=N'F'" & ", EndDate=" & SAFServFunctions.SQLDate(Today, False, False) & " from SAFNote N, SAFNoteRow R WHERE N.ID=R.IDSAFNote AND R.ID=" & mSAFNoteRow & " AND N.Type<>'1' AND (SELECT COUNT(*) FROM SAFNoteRow X WHERE N.ID=X.IDSAFNote AND X.Status<>'F')=0", SQLExecuteEnum.SQLExecuteNormal)
 			
 			'update the returning params...
 4:			SAFServFunctions.ParamsValue(pParams, "ReturnID") = mSAFNoteRow

@@ -64,7 +64,7 @@ Public Class SAFURights
                         ' unquoted through CStr.
                         mSAFConnect.ExecuteSQL("UPDATE SAFURights " & _
                                     "SET FSQLCondition = '" & Replace(Trim(vValue), "'", "''") & "'" & _
-                                    " WHERE ID = " & CStr(vSAFURights.Field("ID")), SAFTypeLibNET.SQLExecuteEnum.SAFSQLExecute_Normal)
+                                    " WHERE ID = " & CStr(vSAFURights.Field("ID")), SAFTypeLibNET.SQLExecuteEnum.SQLExecuteNormal)
                     End If
                     ' Without this advance, the loop never reaches EOF.
                     vSAFURights.NextRec()

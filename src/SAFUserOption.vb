@@ -32,7 +32,7 @@ Public Class SAFUserOption
                     ' change.
                     mSAFConnect.ExecuteSQL("UPDATE O " &
                                 " SET OptValue=N'0' from SAFUserOption O, SAFOptionList L WHERE O.Category=L.Category AND O.Name=L.Name AND " &
-                                "L.Type=N'ID' AND (O.OptValue IS NULL OR O.OptValue=N'')", SQLExecuteEnum.Execute_Only)
+                                "L.Type=N'ID' AND (O.OptValue IS NULL OR O.OptValue=N'')", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
             ' The thresholds are not in ascending order, and each block is tested on its own. A
@@ -41,27 +41,27 @@ Public Class SAFUserOption
                 If SAFServFunctions.ParamsValue(params, "Action") = "Update_View" Then
                     ' Both tables are renamed together so the Category/Name join between
                     ' SAFUserOption and SAFOptionList still pairs the rows afterwards.
-                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET Name=N'SourceDocNo' WHERE Name=N'DocNo'", SQLExecuteEnum.Execute_Only)
-                    mSAFConnect.ExecuteSQL("UPDATE SAFOptionList SET Name=N'SourceDocNo' WHERE Name=N'DocNo'", SQLExecuteEnum.Execute_Only)
+                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET Name=N'SourceDocNo' WHERE Name=N'DocNo'", SQLExecuteEnum.SQLExecuteNormal)
+                    mSAFConnect.ExecuteSQL("UPDATE SAFOptionList SET Name=N'SourceDocNo' WHERE Name=N'DocNo'", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
             If lastStrucChange < 37162 Then
                 If SAFServFunctions.ParamsValue(params, "Action") = "Update_View" Then
                     ' 'Auto' and '-1' become '-1'. Every other value, including NULL (the
                     ' comparisons are not true), becomes '0'. For example, 'Manual' becomes '0'.
-                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET OptValue=case when (OptValue=N'Auto' OR OptValue=N'-1') then '-1' else '0' end WHERE Name=N'EnterDocument'", SQLExecuteEnum.Execute_Only)
+                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET OptValue=case when (OptValue=N'Auto' OR OptValue=N'-1') then '-1' else '0' end WHERE Name=N'EnterDocument'", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
             If lastStrucChange < 38499 Then
                 If SAFServFunctions.ParamsValue(params, "Action") = "Update_View" Then
-                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET Category=N'APSDInvoice' WHERE Category=N'APInvoice'", SQLExecuteEnum.Execute_Only)
+                    mSAFConnect.ExecuteSQL("UPDATE SAFUserOption SET Category=N'APSDInvoice' WHERE Category=N'APInvoice'", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
             If lastStrucChange < 43895 Then
                 If SAFServFunctions.ParamsValue(params, "Action") = "Update_View" Then
                     ' Moves only the AddDebtsToDirectDebits option. Other options in the Export
                     ' category keep their category.
-                    mSAFConnect.ExecuteSQL("update SAFUserOption set Category=N'E_Invoice' where Category=N'Export' and Name=N'AddDebtsToDirectDebits'", SQLExecuteEnum.Execute_Only)
+                    mSAFConnect.ExecuteSQL("update SAFUserOption set Category=N'E_Invoice' where Category=N'Export' and Name=N'AddDebtsToDirectDebits'", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
             If lastStrucChange < 43909 Then
@@ -69,7 +69,7 @@ Public Class SAFUserOption
                     ' '1' becomes 'Yes', and anything else, NULL included, becomes an empty
                     ' string. The LIKE pattern matches any category ending in '.SDInvoice', such
                     ' as 'X.SDInvoice'.
-                    mSAFConnect.ExecuteSQL("update SAFUserOption set OptValue=case when OptValue=N'1' then N'Yes' else N'' end where Name=N'CombinedInvoice' and Category like N'%.SDInvoice'", SQLExecuteEnum.Execute_Only)
+                    mSAFConnect.ExecuteSQL("update SAFUserOption set OptValue=case when OptValue=N'1' then N'Yes' else N'' end where Name=N'CombinedInvoice' and Category like N'%.SDInvoice'", SQLExecuteEnum.SQLExecuteNormal)
                 End If
             End If
         End If

@@ -242,16 +242,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum SQLExecuteEnum
-        eDontUpdateStatus = 0
-        Execute_Only = 1
-        SAFExecuteDefault = 2
-        SAFExecuteNoResults = 3
-        SAFSQLExecute_Normal = 4
-        sqlAsync = 5
-        SQLExecuteEnum_conExecForward = 6
-        SQLExecuteEnum_conExecType_AC = 7
-        sqlExecuteNoRecords = 8
-        SQLExecuteNormal = 9
+        SQLExecuteNormal = 1
     End Enum
 
     Public Enum SAFFindDirectionEnum
