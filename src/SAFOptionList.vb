@@ -208,8 +208,8 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Private Function Init() As Boolean Implements ISAFObject.Init
         Init = mData.Init
     End Function
-    Private Function Add() As Boolean Implements ISAFObject.AddNew
-        Add = mData.AddNew
+    Private Function AddNew() As Boolean Implements ISAFObject.AddNew
+        AddNew = mData.AddNew
     End Function
     Private Function Update() As Boolean Implements ISAFObject.Update
         Update = mData.Update

@@ -41,7 +41,7 @@ Imports Mellaria.SAF.ServFunctions
     ''' mSAFConnect.Parent. Params is ByRef, so a caller that passed Nothing gets the new params
     ''' object back.
     ''' </summary>
-    Private Function SAFTYPELIBNET_ISAFObject_Execute(ByVal name As String, Optional ByRef params As SAFPARAMSTYPELIB.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements SAFTYPELIBNET.ISAFObject.Execute
+    Private Function Execute(ByVal name As String, Optional ByRef params As SAFPARAMSTYPELIB.ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements SAFTYPELIBNET.ISAFObject.Execute
         If params Is Nothing Then
             params = mSAFConnect.Parent.newISAFParams
             ' A pID of 0 is not stored, so 0 cannot be passed as an ID this way. Any other value
@@ -360,27 +360,27 @@ Imports Mellaria.SAF.ServFunctions
         Return mData.CancelUpdate
     End Function
 
-    Private Function IsafObject_Delete() As Boolean Implements SAFTYPELIBNET.ISAFObject.Delete
+    Private Function Delete() As Boolean Implements SAFTYPELIBNET.ISAFObject.Delete
         Return mData.Delete
     End Function
 
-    Private Function IsafObject_Move(off As Integer, Optional start As Object = Nothing) As Boolean Implements SAFTYPELIBNET.ISAFObject.Move
+    Private Function Move(off As Integer, Optional start As Object = Nothing) As Boolean Implements SAFTYPELIBNET.ISAFObject.Move
         Return mData.Move(off, start)
     End Function
 
-    Private Function IsafObject_FirstRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.FirstRec
+    Private Function FirstRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.FirstRec
         Return mData.FirstRec
     End Function
 
-    Private Function IsafObject_LastRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.LastRec
+    Private Function LastRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.LastRec
         Return mData.LastRec
     End Function
 
-    Private Function IsafObject_PrevRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.PrevRec
+    Private Function PrevRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.PrevRec
         Return mData.PrevRec
     End Function
 
-    Private Function IsafObject_NextRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.NextRec
+    Private Function NextRec() As Boolean Implements SAFTYPELIBNET.ISAFObject.NextRec
         Return mData.NextRec
     End Function
 
@@ -393,7 +393,7 @@ Imports Mellaria.SAF.ServFunctions
     Private Function Requery(Optional ByVal memberQuery As Boolean = True, Optional ByVal deep As Boolean = False, Optional ByVal localQuery As Boolean = False) As Boolean Implements SAFTYPELIBNET.ISAFObject.Requery
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
-    Private Function IsafObject_Find(vFind As String, Optional direction As SAFTYPELIBNET.SAFFindDirectionEnum = SAFTYPELIBNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTYPELIBNET.ISAFObject.Find
+    Private Function Find(vFind As String, Optional direction As SAFTYPELIBNET.SAFFindDirectionEnum = SAFTYPELIBNET.SAFFindDirectionEnum.SAFFindFirst) As Boolean Implements SAFTYPELIBNET.ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
@@ -484,7 +484,7 @@ Imports Mellaria.SAF.ServFunctions
         End Get
     End Property
 
-    Private ReadOnly Property IsafObject_EoF() As Boolean Implements SAFTYPELIBNET.ISAFObject.EOF
+    Private ReadOnly Property EOF() As Boolean Implements SAFTYPELIBNET.ISAFObject.EOF
         Get
             Return mData.EOF
         End Get

@@ -414,7 +414,7 @@ Public Class SAFWidget
         End Set
     End Property
 
-    Private Property _SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
+    Private Property SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
         Get
             Return mSAFConnect
         End Get
