@@ -9,7 +9,7 @@ Imports Mellaria.SAF.SAFTypeLibNET.ISAFFieldAttributeEnum
 Imports Mellaria.SAF.SAFTypeLibNET.IndexTypeEnum
 Imports Mellaria.SAF.SAFTypeLibNET.SQLExecuteEnum
 Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFServFunctions
+Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 
 Partial Public Class SAFLanguage
     Implements ISAFObject
