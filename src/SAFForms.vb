@@ -28,12 +28,12 @@ Private Sub OnDelete()
     ' Option Compare Text makes this comparison ignore case, so "saf" and "Saf" prefixes also mark
     ' a system record. Leading blanks are trimmed first.
     If Left(Trim(mData.Field("SAFIndex")), 3) = "SAF" Then
-        ' The block applies only when the company read-only attribute is False. When it is True,
-        ' system records can be deleted.
-        If Not mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServerAttributeEnum_laS_CompanyReadOnly) Then
+        ' The block applies only when the diagnostic attribute is False. When it is True, system
+        ' records can be deleted.
+        If Not mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SysDiagnostic) Then
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_SysRecordDelete", SAFLanguageEnum.SAFLanguageEnum_lanEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
+            Err.Description = mSAFConnect.Parent.Translate("Err_SysRecordDelete", SAFLanguageEnum.langEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
             Err.Raise(-2147220892)
         End If
     End If
@@ -54,12 +54,12 @@ Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         ' With no current record there is nothing to check, so the object counts as valid.
         If mData.EOF Then Return True
         If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-            mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLanguageEnum_lanEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLanguageEnum_lanEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
+            mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.langEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.langEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
             Return False
         End If
         If Left(Trim(mData.Field("SAFIndex")), 3) = "SAF" Then
-            If Not mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAFServerAttributeEnum_laS_CompanyReadOnly) Then
-                mErrorDescription = mSAFConnect.Parent.Translate("Err_SysRecordChange", SAFLanguageEnum.SAFLanguageEnum_lanEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
+            If Not mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SysDiagnostic) Then
+                mErrorDescription = mSAFConnect.Parent.Translate("Err_SysRecordChange", SAFLanguageEnum.langEnglish, SAFLanguageEnum.SAFLanguageEnum_lanBulgarian)
                 Return False
             End If
         End If

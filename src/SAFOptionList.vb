@@ -40,7 +40,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             If Not IsDBNull(mData.Field("SAFIndex")) AndAlso Left(Trim(CStr(mData.Field("SAFIndex"))), 3) = "SAF" Then
                 ' With diagnostics on, system records pass this check and can be changed.
                 If Not CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SysDiagnostic)) Then
-                    mErrorDescription = mSAFConnect.Parent.Translate("Err_SysRecordChange", SAFLanguageEnum.SAFLanguageEnglish, SAFLanguageEnum.SAFLanguageGreek)
+                    mErrorDescription = mSAFConnect.Parent.Translate("Err_SysRecordChange", SAFLanguageEnum.langEnglish, SAFLanguageEnum.SAFLanguageGreek)
                     IsValid = False
                 End If
             End If

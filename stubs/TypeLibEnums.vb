@@ -346,15 +346,12 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     Public Enum SAFLanguageEnum
         langCurrent = 0
         langEnglish = 1
-        SAFLanguageEnglish = 2
-        SAFLanguageEnum_lanEnglish = 3
-        SAFLanguageGreek = 4
-        SAFLanguageEnum_lanBulgarian = 5
+        SAFLanguageGreek = 2
+        SAFLanguageEnum_lanBulgarian = 3
     End Enum
 
     Public Enum SAFServerAttributeEnum
-        SAFServerAttributeEnum_laS_CompanyReadOnly = 1
-        SysDiagnostic = 2
+        SysDiagnostic = 1
     End Enum
 
     Public Enum SAFRecordSetType

@@ -105,7 +105,7 @@ Public Class RecordTests
             Dim vError As Exception = Assert.ThrowsAny(Of Exception)(Function() vForm.Delete())
             Assert.Equal("Err_SysRecordDelete", vError.Message)
 
-            vDb.Server.Attributes(SAFServerAttributeEnum.SAFServerAttributeEnum_laS_CompanyReadOnly) = True
+            vDb.Server.Attributes(SAFServerAttributeEnum.SysDiagnostic) = True
             vForm.Field("NAME") = "changed"
             Assert.True(vForm.IsValid)
             vForm.CancelUpdate()
