@@ -59,7 +59,7 @@ End Select
             .FType = SAFDataType.kLong
             .Attributes(ISAFFieldAttributeEnum.kSAFKey) = True
             .Attributes(ISAFFieldAttributeEnum.kSAFIsNull) = True
-            .IndexType = IndexTypeEnum.kSAFCluster
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         lFields.Add(lField)
 
@@ -142,7 +142,7 @@ End Select
             .FType = SAFDataType.kLong
             .Attributes(ISAFFieldAttributeEnum.kSAFIsNull) = True
             .Attributes(ISAFFieldAttributeEnum.kSAFIsDefault) = True
-            .IndexType = IndexTypeEnum.kSAFRegular
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 

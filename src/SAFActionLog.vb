@@ -46,7 +46,7 @@ Imports System.Runtime.InteropServices
 				.Attributes(ISAFFieldAttributeEnum.SAFFA_Key) = True
 				' ID is identity, key and primary index. SAFOA_ClusterSettings also names ID
 				' as clustered and primary, and the two must stay in step.
-				.IndexType = IndexTypeEnum.SAFIT_Primary
+				.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 			.Add(vField)
 
@@ -74,7 +74,7 @@ Imports System.Runtime.InteropServices
 				.FType = SAFDataType.SAFDT_Date
 				.Attributes(ISAFFieldAttributeEnum.SAFFA_Persistent) = True
 				' Secondary index on TS, matching I_SAFActionLog_TS in SAFOA_ClusterSettings.
-				.IndexType = IndexTypeEnum.SAFIT_Secondary
+				.IndexType = IndexTypeEnum.IndexSecondary
 			End With
 			.Add(vField)
 
@@ -141,7 +141,7 @@ Imports System.Runtime.InteropServices
 				.Attributes(ISAFFieldAttributeEnum.SAFFA_Filterable) = True
 				' Secondary index on IDSAFUSER, matching I_SAFActionLog_IDSAFUSER in
 				' SAFOA_ClusterSettings. The SAFUSER link below also reads this column.
-				.IndexType = IndexTypeEnum.SAFIT_Secondary
+				.IndexType = IndexTypeEnum.IndexSecondary
 			End With
 			.Add(vField)
 

@@ -111,7 +111,7 @@ Public Class SAFDay
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldPrimaryKey) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldHidden) = True
 
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypePrimary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
 
         End With
 
@@ -146,7 +146,7 @@ Public Class SAFDay
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
             ' The unique index means the table holds at most one row per date. The
             ' SAFOA_ClusterSettings attribute reports the same index.
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFIndexTypeUnique
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexUnique
         End With
 
         flds.Add(f)

@@ -103,7 +103,7 @@ Public Class SAFFile
 				.FType = SAFDataType.[Long]
 				.Attributes(ISAFFieldAttributeEnum.Required) = True
 				.Attributes(ISAFFieldAttributeEnum.Selectable) = True
-				.IndexType = IndexTypeEnum.IndexPrimaryKey
+				.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 			.Add(fld)
 

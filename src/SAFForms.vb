@@ -181,7 +181,7 @@ Private Sub InitFields()
         .FType = SAFDataType.SAFDataType_lngFixed
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaPK) = True
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaRTS) = True
-        .IndexType = IndexTypeEnum.IndexTypeEnum_laiUnique
+        .IndexType = IndexTypeEnum.IndexPrimary
     End With
     Fields.Add(Field)
     Field = Fields.newField
@@ -199,7 +199,7 @@ Private Sub InitFields()
         .Size = 127
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaREQ) = True
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaUPD) = True
-        .IndexType = IndexTypeEnum.IndexTypeEnum_laiUniqueNotClustered
+        .IndexType = IndexTypeEnum.IndexUnique
     End With
     Fields.Add(Field)
     Field = Fields.newField
@@ -216,7 +216,7 @@ Private Sub InitFields()
         .Size = 127
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaREQ) = True
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaUPD) = True
-        .IndexType = IndexTypeEnum.IndexTypeEnum_laiUniqueNotClustered
+        .IndexType = IndexTypeEnum.IndexUnique
     End With
     Fields.Add(Field)
     Field = Fields.newField
@@ -284,7 +284,7 @@ Private Sub InitFields()
         .Size = 127
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaREQ) = True
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaUPD) = True
-        .IndexType = IndexTypeEnum.IndexTypeEnum_laiNotUnique
+        .IndexType = IndexTypeEnum.IndexSecondary
     End With
     Fields.Add(Field)
     Field = Fields.newField
@@ -402,7 +402,7 @@ Private Sub InitFields()
         .FType = SAFDataType.SAFDataType_lngFixed
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaRTS) = True
         .Attributes(ISAFFieldAttributeEnum.ISAFFieldAttributeEnum_lfaFK) = True
-        .IndexType = IndexTypeEnum.IndexTypeEnum_laiNotUnique
+        .IndexType = IndexTypeEnum.IndexSecondary
     End With
     Fields.Add(Field)
     Field = Fields.newField
@@ -667,8 +667,7 @@ Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) A
                 Dim Ret As ISAFParams
                 Ret = mSAFConnect.Parent.newISAFParams
                 ' These index definitions must stay in step with the IndexType values in
-                ' InitFields. ID is primary and clustered, which is why CODE and DXCODE use the
-                ' unique not-clustered type.
+                ' InitFields. ID is primary and clustered, and CODE and DXCODE are unique.
                 ParamsValue(Ret, "Clustered") = "ID"
                 ParamsValue(Ret, "Primary") = "ID"
                 ParamsValue(Ret, "U_SAFForms_CODE", "Unique") = True

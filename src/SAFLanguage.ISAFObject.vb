@@ -73,11 +73,11 @@ Partial Public Class SAFLanguage
             With fld
                 .Name = "ID"
                 .FType = SAFint
-                ' ID is the only mandatory field and the only one with IndexOnly. SAFOA_ClusterSettings
+                ' ID is the only mandatory field and the only one with IndexPrimary. SAFOA_ClusterSettings
                 ' names it as both the clustered and the primary key.
                 .Attributes(SAFMandatory) = True
                 .Attributes(SAFIndexed) = True
-                .IndexType = IndexOnly
+                .IndexType = IndexPrimary
             End With
             .Add(fld)
             fld = .newField()
@@ -94,7 +94,7 @@ Partial Public Class SAFLanguage
                 .Size = 127
                 .Attributes(SAFRequired) = True
                 .Attributes(SAFUnicode) = True
-                .IndexType = IndexAdditional
+                .IndexType = IndexSecondary
             End With
             .Add(fld)
             fld = .newField()
@@ -104,7 +104,7 @@ Partial Public Class SAFLanguage
                 .Size = 127
                 .Attributes(SAFRequired) = True
                 .Attributes(SAFUnicode) = True
-                .IndexType = IndexAdditional
+                .IndexType = IndexSecondary
             End With
             .Add(fld)
             fld = .newField()
@@ -114,7 +114,7 @@ Partial Public Class SAFLanguage
                 .Size = 127
                 .Attributes(SAFRequired) = True
                 .Attributes(SAFUnicode) = True
-                .IndexType = IndexAdditional
+                .IndexType = IndexSecondary
             End With
             .Add(fld)
             fld = .newField()
@@ -135,7 +135,7 @@ Partial Public Class SAFLanguage
                 .Size = 127
                 .Attributes(SAFRequired) = True
                 .Attributes(SAFUnicode) = True
-                .IndexType = IndexAdditional
+                .IndexType = IndexSecondary
             End With
             .Add(fld)
             ' The query is assigned after the field list has been built.
@@ -312,7 +312,7 @@ Partial Public Class SAFLanguage
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             ' SAFOA_ClusterSettings builds a new parameter set on every read. Its index entries must
-            ' match the fields given IndexAdditional in InitFields, and its ID entries must
+            ' match the fields given IndexSecondary in InitFields, and its ID entries must
             ' match the ID field.
             Select Case index
                 Case SAFOA_ClusterSettings

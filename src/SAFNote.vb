@@ -99,7 +99,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaCanSort) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexedUnique
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -218,7 +218,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -227,7 +227,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -236,7 +236,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -245,7 +245,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -265,7 +265,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -274,7 +274,7 @@ CatchErr:
                 .FType = SAFTypeLibNET.SAFDataType.sdtINT
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.sfaRequired) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.eIndexed
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(tmpField)
             tmpField = .newField
@@ -605,7 +605,7 @@ CatchErr:
             Dim data(,) As Object
             Select Case index
                 ' Describes the table's indexes: ID clustered and primary, plus one single-field
-                ' index I_SAFNote_<field> for each field marked eIndexed in InitFields.
+                ' index I_SAFNote_<field> for each field marked IndexSecondary in InitFields.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
                     tmpParams = mSAFConnect.Parent.newISAFParams
                     With tmpParams

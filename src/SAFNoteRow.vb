@@ -75,7 +75,7 @@ Err_:
 	End Function
 	
 	''' <summary>
-	''' Rebuilds the field list from scratch. The three indexNotUnique fields must match the index
+	''' Rebuilds the field list from scratch. The three IndexSecondary fields must match the index
 	''' names listed in the SAFOA_ClusterSettings attribute.
 	''' </summary>
 	Private Sub InitFields()
@@ -90,7 +90,7 @@ Err_:
 				.FType = SAFDataType.sqlInteger
 				.Attributes(ISAFFieldAttributeEnum.fldKey) = True
 				.Attributes(ISAFFieldAttributeEnum.fldFixed) = True
-				.IndexType = IndexTypeEnum.indexUnique
+				.IndexType = IndexTypeEnum.IndexPrimary
 			End With
 			.Add(oField)
 			
@@ -196,7 +196,7 @@ Err_:
 				.FType = SAFDataType.sqlInteger
 				.Attributes(ISAFFieldAttributeEnum.fldFixed) = True
 				.Attributes(ISAFFieldAttributeEnum.fldNoSort) = True
-				.IndexType = IndexTypeEnum.indexNotUnique
+				.IndexType = IndexTypeEnum.IndexSecondary
 			End With
 			.Add(oField)
 			
@@ -215,7 +215,7 @@ Err_:
 				.FType = SAFDataType.sqlInteger
 				.Attributes(ISAFFieldAttributeEnum.fldFixed) = True
 				.Attributes(ISAFFieldAttributeEnum.fldNoSort) = True
-				.IndexType = IndexTypeEnum.indexNotUnique
+				.IndexType = IndexTypeEnum.IndexSecondary
 			End With
 			.Add(oField)
 			
@@ -234,7 +234,7 @@ Err_:
 				.FType = SAFDataType.sqlInteger
 				.Attributes(ISAFFieldAttributeEnum.fldFixed) = True
 				.Attributes(ISAFFieldAttributeEnum.fldNoSort) = True
-				.IndexType = IndexTypeEnum.indexNotUnique
+				.IndexType = IndexTypeEnum.IndexSecondary
 			End With
 			.Add(oField)
 			
@@ -507,7 +507,7 @@ Err_:
 		Get
 			Select Case index
 				' A fresh params object is built on each read. Clustered and Primary name this
-				' table's columns, and the index entries must match the indexNotUnique fields in
+				' table's columns, and the index entries must match the IndexSecondary fields in
 				' InitFields.
 				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_ClusterSettings
 					Dim linkParams As ISAFParams

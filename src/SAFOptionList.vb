@@ -74,10 +74,10 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             With fld
                 .Name = "ID"
                 .FType = SAFDataType.SAFInteger
-                ' ID is the item index and cannot be changed once set.
+                ' ID is the primary key and cannot be changed once set.
                 .Attributes(ISAFFieldAttributeEnum.SAFFldAttrChangeBlocked) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFldAttrCatRequired) = True
-                .IndexType = IndexTypeEnum.SAFItemIndex
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(fld)
             fld = .newField

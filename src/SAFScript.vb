@@ -78,7 +78,7 @@ Public Class SAFScript
                 .Attributes(ISAFFieldAttributeEnum.saafCaption) = True
                 ' ID is both the primary and the clustered key; see SAFOA_ClusterSettings in
                 ' Attributes.
-                .IndexType = IndexTypeEnum.idxPrimary
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(Field)
 
@@ -202,7 +202,7 @@ Public Class SAFScript
                 .Attributes(ISAFFieldAttributeEnum.saafMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saafProtected) = True
                 ' This unique index must match U_SAFScript_DXCODE in Attributes.
-                .IndexType = IndexTypeEnum.idxUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(Field)
 
@@ -215,7 +215,7 @@ Public Class SAFScript
                 .Attributes(ISAFFieldAttributeEnum.saafMandatory) = True
                 .Attributes(ISAFFieldAttributeEnum.saafProtected) = True
                 ' This unique index must match U_SAFScript_CODE in Attributes.
-                .IndexType = IndexTypeEnum.idxUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(Field)
             ' The query is set only after every field is in place.

@@ -73,7 +73,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrGenID) = True
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
-            .IndexType = IndexTypeEnum.UniqueIndex
+            .IndexType = IndexTypeEnum.IndexPrimary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -186,7 +186,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -195,7 +195,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -204,7 +204,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -213,7 +213,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -222,7 +222,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -239,7 +239,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -248,7 +248,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -257,7 +257,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         field = fields.newField()
@@ -266,7 +266,7 @@ Public Class SAFShortcut
             .FType = OLE_TYPES.OLE_INTEGER
             .Attributes(ISAFFieldAttributeEnum.AttrKey) = True
             .Attributes(ISAFFieldAttributeEnum.AttrCanBeNull) = True
-            .IndexType = IndexTypeEnum.NonUniqueIndex
+            .IndexType = IndexTypeEnum.IndexSecondary
         End With
         fields.Add(field)
         ' LINKS

@@ -84,7 +84,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFTYPELIBNET.SAFDataType.SAF_Long
                 .Attributes(SAFTYPELIBNET.ISAFFieldAttributeEnum.ISAFField_Required) = True
                 .Attributes(SAFTYPELIBNET.ISAFFieldAttributeEnum.ISAFField_ReadOnly) = True
-                .IndexType = SAFTYPELIBNET.IndexTypeEnum.SAFIndex_Primary
+                .IndexType = SAFTYPELIBNET.IndexTypeEnum.IndexPrimary
             End With
             .Add(lField)
             '
@@ -141,7 +141,7 @@ Imports Mellaria.SAF.ServFunctions
                 .Name = "PARENT"
                 .FType = SAFTYPELIBNET.SAFDataType.SAF_Long
                 .Attributes(SAFTYPELIBNET.ISAFFieldAttributeEnum.ISAFField_Indexed) = True
-                .IndexType = SAFTYPELIBNET.IndexTypeEnum.SAFIndex_Cluster
+                .IndexType = SAFTYPELIBNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(lField)
             '
@@ -269,7 +269,7 @@ Imports Mellaria.SAF.ServFunctions
                 .FType = SAFTYPELIBNET.SAFDataType.SAF_Long
                 .Attributes(SAFTYPELIBNET.ISAFFieldAttributeEnum.ISAFField_ReadOnly) = True
                 .Attributes(SAFTYPELIBNET.ISAFFieldAttributeEnum.ISAFField_Refreshed) = True
-                .IndexType = SAFTYPELIBNET.IndexTypeEnum.SAFIndex_Cluster
+                .IndexType = SAFTYPELIBNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(lField)
             '

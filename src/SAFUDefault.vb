@@ -63,7 +63,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsKey) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.sequential
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
         End With
         lFields.Add(lField)
 
@@ -158,7 +158,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -168,7 +168,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -178,7 +178,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -188,7 +188,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -198,7 +198,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -208,7 +208,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -218,7 +218,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 
@@ -228,7 +228,7 @@ Public Class SAFUDefault
             .FType = SAFTypeLibNET.SAFDataType.sqlinteger
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrDenyNulls) = True
             .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttrIsForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.secondary
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
         End With
         lFields.Add(lField)
 

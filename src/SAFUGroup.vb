@@ -59,7 +59,7 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
                 .FType = SAFDataType.sdInteger
                 .Attributes(ISAFFieldAttributeEnum.Required) = True
                 .Attributes(ISAFFieldAttributeEnum.PrimaryKey) = True
-                .IndexType = IndexTypeEnum.sfftUnique
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(field)
 
@@ -78,7 +78,7 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
                 .FType = SAFDataType.sdInteger
                 .Attributes(ISAFFieldAttributeEnum.PrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.Indexed) = True
-                .IndexType = IndexTypeEnum.sfftNonUnique
+                .IndexType = IndexTypeEnum.IndexSecondary
             End With
             .Add(field)
 
@@ -88,7 +88,7 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
                 .FType = SAFDataType.sdInteger
                 .Attributes(ISAFFieldAttributeEnum.PrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.Indexed) = True
-                .IndexType = IndexTypeEnum.sfftNonUnique
+                .IndexType = IndexTypeEnum.IndexSecondary
             End With
             .Add(field)
 

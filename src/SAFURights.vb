@@ -114,7 +114,7 @@ Public Class SAFURights
                 .FType = SAFTypeLibNET.SAFDataType.SAFLong
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttribute_Required) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttribute_InPrimaryKey) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimaryIndex
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexPrimary
             End With
             .Add(vField)
 
@@ -240,7 +240,7 @@ Public Class SAFURights
                 .FType = SAFTypeLibNET.SAFDataType.SAFLong
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttribute_InPrimaryKey) = True
                 .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFFieldAttribute_Indexed) = True
-                .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFNormalIndex
+                .IndexType = SAFTypeLibNET.IndexTypeEnum.IndexSecondary
             End With
             .Add(vField)
 

@@ -47,7 +47,7 @@ Public Class SAFUTrees
         .Attributes(ISAFFieldAttributeEnum.safFldReadOnly) = True
         ' ID is the read-only primary key, and it is the column used to position records through
         ' Execute.
-        .IndexType = IndexTypeEnum.safIdxPrimaryKey
+        .IndexType = IndexTypeEnum.IndexPrimary
       End With
       .Add(field)
 
@@ -145,7 +145,7 @@ Public Class SAFUTrees
         ' The owning user is required. It is read-only here, so it has to be supplied when the
         ' record is created.
         .Attributes(ISAFFieldAttributeEnum.safFldMandatory) = True
-        .IndexType = IndexTypeEnum.safIdxForeignKey
+        .IndexType = IndexTypeEnum.IndexSecondary
       End With
       .Add(field)
 
@@ -157,7 +157,7 @@ Public Class SAFUTrees
         .Attributes(ISAFFieldAttributeEnum.safFldReadOnly) = True
         ' The tree node is required and read-only for the same reason as IDSAFUSER.
         .Attributes(ISAFFieldAttributeEnum.safFldMandatory) = True
-        .IndexType = IndexTypeEnum.safIdxForeignKey
+        .IndexType = IndexTypeEnum.IndexSecondary
       End With
       .Add(field)
 

@@ -64,9 +64,9 @@ Public Class SAFUser
                 .ftype = SAFDataType.SAFDATATYPE_LONG
                 .Attributes(ISAFFieldAttributeEnum.SAFFIELD_REQUIRED) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFIELD_NOTEMPTY) = True
-                ' ID gets no field-level index, because its key comes from the Clustered and
-                ' Primary entries in the default query attributes.
-                .IndexType = IndexTypeEnum.INDEX_NOT
+                ' ID is the primary key, as the Clustered and Primary entries of the cluster
+                ' settings say.
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(mField)
 
@@ -178,8 +178,8 @@ Public Class SAFUser
                 .Attributes(ISAFFieldAttributeEnum.SAFFIELD_NOTEMPTY) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFIELD_NOTCOPY) = True
                 ' IDPARTNER is the only field flagged as a unique index. It matches
-                ' I_SAFUser_IDPARTNER in the default query attributes.
-                .IndexType = IndexTypeEnum.INDEX_UNIQ
+                ' I_SAFUser_IDPARTNER in the cluster settings.
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(mField)
 

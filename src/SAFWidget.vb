@@ -67,7 +67,7 @@ Public Class SAFWidget
                 .FType = SAFDataType.SAFIntegerType
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldAutoincrement) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldPrimaryKey) = True
-                .IndexType = IndexTypeEnum.SAFIndexClustered
+                .IndexType = IndexTypeEnum.IndexPrimary
             End With
             .Add(tempField)
             tempField = .newField
@@ -173,7 +173,7 @@ Public Class SAFWidget
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
-                .IndexType = IndexTypeEnum.SAFIndexUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(tempField)
             tempField = .newField
@@ -183,7 +183,7 @@ Public Class SAFWidget
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldNotNull) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFFieldReadOnly) = True
-                .IndexType = IndexTypeEnum.SAFIndexUnique
+                .IndexType = IndexTypeEnum.IndexUnique
             End With
             .Add(tempField)
         End With

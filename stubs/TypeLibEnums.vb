@@ -172,44 +172,9 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum IndexTypeEnum
-        eIndexed = 1
-        eIndexedUnique = 2
-        idxPrimary = 3
-        idxUnique = 4
-        indexNotUnique = 5
-        IndexAdditional = 6
-        IndexOnly = 7
-        IndexPrimary = 8
-        IndexPrimaryKey = 9
-        IndexSecondary = 10
-        IndexTypeEnum_laiNotUnique = 11
-        IndexTypeEnum_laiUnique = 12
-        IndexTypeEnum_laiUniqueNotClustered = 13
-        indexUnique = 14
-        INDEX_NOT = 15
-        INDEX_UNIQ = 16
-        kSAFCluster = 17
-        kSAFRegular = 18
-        NonUniqueIndex = 19
-        safIdxForeignKey = 20
-        safIdxPrimaryKey = 21
-        SAFIndexClustered = 22
-        SAFIndexTypePrimary = 23
-        SAFIndexTypeUnique = 24
-        SAFIndexUnique = 25
-        SAFIndex_Cluster = 26
-        SAFIndex_Primary = 27
-        SAFItemIndex = 28
-        SAFIT_Primary = 29
-        SAFIT_Secondary = 30
-        SAFNormalIndex = 31
-        SAFPrimaryIndex = 32
-        secondary = 33
-        sequential = 34
-        serverDefinedIndexes = 35
-        sfftNonUnique = 36
-        sfftUnique = 37
-        UniqueIndex = 38
+        IndexPrimary = 1
+        IndexUnique = 2
+        IndexSecondary = 3
     End Enum
 
     Public Enum LinkAttributeEnum
