@@ -47,7 +47,7 @@ Module Program
                             vObject.Field(vValue.Key) = vValue.Value
                         Next
                         If Not vObject.IsValid Then
-                            Console.Error.WriteLine(vObject.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                            Console.Error.WriteLine(vObject.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
                             Return 1
                         End If
                         vObject.Update()

@@ -366,7 +366,7 @@ End Select
 
 
     ''' <summary>
-    ''' On failure, the engine's full error text is saved so that Attributes(SAFOA_IsValidErrorDescription) can
+    ''' On failure, the engine's full error text is saved so that Attributes(SAFErrorDescription) can
     ''' return it. A later successful check does not clear the saved text.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
@@ -376,7 +376,7 @@ End Select
             lOK = mData.IsValid
 
             If Not lOK Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
 
                 Return False
             Else
@@ -449,7 +449,7 @@ End Select
 
             ' This returns the text saved by the last failed IsValid, not the engine's own value.
             ' It is empty until a check fails.
-            Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+            Case ISAFObjectAttributeEnum.SAFErrorDescription
                 ISAFObject_Attributes = mErrorDescription
 
                 Exit Property

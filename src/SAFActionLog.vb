@@ -320,10 +320,10 @@ Imports System.Runtime.InteropServices
 			Dim vRes As Boolean = mData.IsValid
 
 			If Not vRes Then
-				' The inner object's error text is copied so the SAFOA_IsValidErrorDescription
+				' The inner object's error text is copied so the SAFErrorDescription
 				' attribute can return it. A successful check does not clear it, so the last
 				' failure's text remains.
-				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+				mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
 				Return False
 			Else
 				' Both branches for a valid inner object return True.
@@ -362,7 +362,7 @@ Imports System.Runtime.InteropServices
 					ParamsValue(vParams, {"I_SAFActionLog_IDSAFUSER", "Field_1"}) = "IDSAFUSER"
 					Attributes = vParams
 
-				Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+				Case ISAFObjectAttributeEnum.SAFErrorDescription
 					Attributes = mErrorDescription
 
 				Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorNumber

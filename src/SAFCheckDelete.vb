@@ -32,7 +32,7 @@ Public Class SAFCheckDelete
     Private mParent As ISAFObject
 
     ''' <summary>
-    ''' Error text copied from mData by IsValid and returned for SAFOA_IsValidErrorDescription. It is empty until the
+    ''' Error text copied from mData by IsValid and returned for SAFErrorDescription. It is empty until the
     ''' first failed check.
     ''' </summary>
     Private mErrorDescription As String = ""
@@ -1610,7 +1610,7 @@ Public Class SAFCheckDelete
     End Property
 
     ''' <summary>
-    ''' Reports mData's validity. On failure it also stores mData's error text so that SAFOA_IsValidErrorDescription
+    ''' Reports mData's validity. On failure it also stores mData's error text so that SAFErrorDescription
     ''' can return it later.
     ''' </summary>
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
@@ -1619,9 +1619,9 @@ Public Class SAFCheckDelete
             res = mData.IsValid
             If Not res Then
                 ' The error text is copied from mData only when the check fails. A later
-                ' successful check leaves it in place, so SAFOA_IsValidErrorDescription can report the text of an
+                ' successful check leaves it in place, so SAFErrorDescription can report the text of an
                 ' older failure. Before the first failure it is the empty string.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -1659,7 +1659,7 @@ Public Class SAFCheckDelete
                     ParamsValue(params, "I_SAFCheckDelete_SAFTYPE", _
                                 "Field_1") = "SAFTYPE"
                     ISAFObject_Attributes = params
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                 ' SAFOAedit, SAFOAdelete and SAFOAhidden are fixed answers and never consult
                 ' mData. AddNew, Update and Delete still forward to mData without looking at them.

@@ -329,7 +329,7 @@ Public Class SAFDay
     End Property
 
     ''' <summary>
-    ''' When mData is invalid, its last error is copied here so that Attributes(SAFOA_IsValidErrorDescription)
+    ''' When mData is invalid, its last error is copied here so that Attributes(SAFErrorDescription)
     ''' can return it.
     ''' </summary>
     Private ReadOnly Property IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
@@ -339,7 +339,7 @@ Public Class SAFDay
             res = mData.IsValid
 
             If res = False Then
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
                 IsValid = False
                 Exit Property
             End If
@@ -378,7 +378,7 @@ Public Class SAFDay
                     Exit Property
 
                 ' Only IsValid updates this value. It is empty until a validity check has failed.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     Attributes = mErrorDescription : Exit Property
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectFilterOnFly
                     Attributes = False : Exit Property

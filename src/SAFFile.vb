@@ -18,7 +18,7 @@ Public Class SAFFile
 	Private mParent As ISAFObject
 
 	''' <summary>
-	''' This is set only by IsValid and read back through SAFOA_IsValidErrorDescription.
+	''' This is set only by IsValid and read back through SAFErrorDescription.
 	''' </summary>
 	Private mErrorDescription As String = ""
 
@@ -27,7 +27,7 @@ Public Class SAFFile
 			' The shared layer's own check runs first, so its error text is reported instead
 			' of the FileGUID message.
 			If Not mData.IsValid Then
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
 				Return False
 			End If
 			' With no current record there is no FileGUID to check, so the object counts as
@@ -416,7 +416,7 @@ Public Class SAFFile
 					referedBy(20, 0) = "WRPersonVacation" : referedBy(20, 1) = "IDSAFFILE" : referedBy(20, 2) = True
 					referedBy(21, 0) = "WRPersonAuto" : referedBy(21, 1) = "IDSAFFILE" : referedBy(21, 2) = True
 					Attributes = referedBy
-				Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+				Case ISAFObjectAttributeEnum.SAFErrorDescription
 					Return mErrorDescription
 				' Translation is reported as inactive, and this object is not a translation
 				' owner.

@@ -48,7 +48,7 @@ Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         ' The generic object's own check comes first. Its error text is copied so the
         ' ErrorDescription attribute returns it.
         If Not mData.IsValid Then
-            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+            mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
             Return False
         End If
         ' With no current record there is nothing to check, so the object counts as valid.
@@ -695,7 +695,7 @@ Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) A
                 Ret(3, 1) = "IDFIRST"
                 Ret(3, 2) = True
                 Return Ret
-            Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+            Case ISAFObjectAttributeEnum.SAFErrorDescription
                 Return mErrorDescription
             Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_lanArchive
                 Return False

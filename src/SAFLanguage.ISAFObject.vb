@@ -289,9 +289,9 @@ Partial Public Class SAFLanguage
         Get
             ISAFObject_IsValid = mData.IsValid
             ' On failure the data object's error text is copied, so a later read of
-            ' Attributes(SAFOA_IsValidErrorDescription) returns it.
+            ' Attributes(SAFErrorDescription) returns it.
             If Not ISAFObject_IsValid Then
-                mErrorDescription = mData.Attributes(SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(SAFErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ISAFObject_IsValid = True
@@ -325,7 +325,7 @@ Partial Public Class SAFLanguage
                     SAFServFunctions.ParamsValue(PKS, "I_SAFLanguage_RUSSIAN", "Field_1") = "RUSSIAN"
                     SAFServFunctions.ParamsValue(PKS, "I_SAFLanguage_SYSTEM", "Field_1") = "SYSTEM"
                     ISAFObject_Attributes = PKS
-                Case SAFOA_IsValidErrorDescription
+                Case SAFErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                 ' Edit and AddNew always read as False and Finished always reads as True,
                 ' whatever the state of mData.

@@ -28,7 +28,7 @@ Public Class SAFNote
     Private mParent       As SAFTypeLibNET.ISAFObject
     ''' <summary>
     ''' Written only when IsValid fails and never cleared. After a later successful check,
-    ''' SAFOA_IsValidErrorDescription still returns the previous text.
+    ''' SAFErrorDescription still returns the previous text.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -568,7 +568,7 @@ CatchErr:
     End Property
 
     ''' <summary>
-    ''' On failure, the data layer's error text is copied so that SAFOA_IsValidErrorDescription can return it.
+    ''' On failure, the data layer's error text is copied so that SAFErrorDescription can return it.
     ''' At EOF the result is True, the same as for a valid record.
     ''' </summary>
     Private ReadOnly Property SAFTypeLibNET_ISAFObject_IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
@@ -576,7 +576,7 @@ CatchErr:
             Dim mRet As Boolean
             mRet = mData.IsValid
             If Not mRet Then
-                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription))
                 SAFTypeLibNET_ISAFObject_IsValid = False
                 Exit Property
             ElseIf mData.EOF Then
@@ -627,7 +627,7 @@ CatchErr:
                     data(0, 1) = "IDSAFNOTE"
                     data(0, 2) = False
                     SAFTypeLibNET_ISAFObject_Attributes = data
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     SAFTypeLibNET_ISAFObject_Attributes = mErrorDescription
                 ' This and etReadOnly are always False for this class and never reach mData.
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.etNoXMLDataIsLoaded

@@ -15,7 +15,7 @@ Imports Mellaria.SAF.ServFunctions
 	Dim mParent As ISAFObject
 	
 	''' <summary>
-	''' Filled only when IsValid fails and returned by the SAFOA_IsValidErrorDescription attribute. Until then
+	''' Filled only when IsValid fails and returned by the SAFErrorDescription attribute. Until then
 	''' it stays empty.
 	''' </summary>
 	Dim mErrorDescription As String = ""
@@ -479,10 +479,10 @@ Err_:
 	Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
 		Get
 			Dim bValid As Boolean = mData.IsValid
-			' The engine's error text is kept so the SAFOA_IsValidErrorDescription attribute can return it
+			' The engine's error text is kept so the SAFErrorDescription attribute can return it
 			' after validation fails.
 			If Not bValid Then
-				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+				mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
 				ISAFObject_IsValid = False
 			Else
 				If mData.EOF Then
@@ -519,7 +519,7 @@ Err_:
 					SAFServFunctions.ParamsValue(linkParams, "I_SAFNoteRow_IDSAFFILE", "Field_1") = "IDSAFFILE"
 					ISAFObject_Attributes = linkParams
 					
-				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+				Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
 					ISAFObject_Attributes = mErrorDescription
 					
 				' Cancel and async status are always False here and are never forwarded to the

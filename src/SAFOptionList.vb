@@ -23,7 +23,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Holds the last error text, returned through SAFOA_IsValidErrorDescription. Only IsValid writes it.
+    ''' Holds the last error text, returned through SAFErrorDescription. Only IsValid writes it.
     ''' </summary>
     Private mErrorDescription As String = ""
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
@@ -32,7 +32,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
             ' when this already failed, and can overwrite the engine's error text.
             IsValid = mData.IsValid
             If IsValid = False Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
             End If
             ' Records whose index begins with "SAF" after leading blanks are trimmed are built-in
             ' system records. Option Compare Text makes this test case-insensitive, so "saf..."
@@ -440,7 +440,7 @@ Imports Mellaria.SAF.SAFParamsTypeLib
                     ParamsValue(params, "Clustered") = "ID"
                     ParamsValue(params, "Primary") = "ID"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Attributes = mErrorDescription
                 Case ISAFObjectAttributeEnum.SAFAttrCacheChilds
                     ' Child records are not cached, and deletes do not cascade to them.

@@ -30,9 +30,9 @@ Public Class SAFScript
     Private ReadOnly Property IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
             ' The engine's own checks run first, and its message is copied here so callers can
-            ' read it through SAFOA_IsValidErrorDescription on this object.
+            ' read it through SAFErrorDescription on this object.
             If Not mData.IsValid Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
                 Return False
             End If
             ' With no current record there is no Code to check, so the object counts as valid.
@@ -412,7 +412,7 @@ Public Class SAFScript
                     IDs(0, 0) = "GRReport" : IDs(0, 1) = "IDSAFSCRIPT"
                     IDs(0, 2) = True
                     Return IDs
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.saavIsNull
                     Return False

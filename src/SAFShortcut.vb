@@ -564,9 +564,9 @@ Public Class SAFShortcut
             Dim res As Boolean
             res = mData.IsValid
             If Not res Then
-                ' The failure text is copied here so a later read of SAFOA_IsValidErrorDescription returns it from
+                ' The failure text is copied here so a later read of SAFErrorDescription returns it from
                 ' this object rather than from mData.
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
                 Return False
             End If
             ' A failed check has already returned above. At EOF the result is True, the same value
@@ -620,7 +620,7 @@ Public Class SAFShortcut
                     dependents(1, 1) = "IDSAFSHORTCUT"
                     dependents(1, 2) = False
                     Return dependents
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return (mErrorDescription)
                 ' The answers below are fixed here and never read from mData. All attributes not
                 ' listed fall through to mData.

@@ -502,7 +502,7 @@ Imports Mellaria.SAF.ServFunctions
             lRet = mData.IsValid()
 
             If lRet = False Then
-                mErrorDescription = mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
 
@@ -555,7 +555,7 @@ Imports Mellaria.SAF.ServFunctions
                     lRet(2, 1) = "IDSAFTREE"
                     lRet(2, 2) = False
                     Return lRet
-                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case SAFTYPELIBNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' From here on the answers are fixed in this class and never read from the engine.
                 ' Any index not listed falls through to the engine.

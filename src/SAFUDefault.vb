@@ -523,7 +523,7 @@ Public Class SAFUDefault
             If Not res Then
                 ' The framework's error text is cached here because the ErrDescription attribute
                 ' getter returns this copy, not mData's.
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
 
@@ -583,7 +583,7 @@ Public Class SAFUDefault
                     dependents(0, 2) = False
                     Return dependents
 
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.SAFObjAttrIsLinked

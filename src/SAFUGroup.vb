@@ -272,12 +272,12 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
 
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            ' On failure the engine's error text is kept so Attributes(SAFOA_IsValidErrorDescription) can report it.
+            ' On failure the engine's error text is kept so Attributes(SAFErrorDescription) can report it.
             Dim res As Boolean = mData.IsValid
             If Not res Then
-                ' mErrorDescription is only written here and is never cleared, so SAFOA_IsValidErrorDescription keeps
+                ' mErrorDescription is only written here and is never cleared, so SAFErrorDescription keeps
                 ' the last failure text until another failure replaces it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -310,7 +310,7 @@ Public Class SAFUGroup : Implements SAFTypeLibNET.ISAFObject
                     SAFServFunctions.ParamsValue(params, "I_SAFUGroup_IDGROUP", "Field_1") = "IDGROUP"
                     SAFServFunctions.ParamsValue(params, "I_SAFUGroup_IDGROUPMEMBER", "Field_1") = "IDGROUPMEMBER"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Attributes = mErrorDescription
                 ' IsDirty and IsNew always report False and Read always reports True, whatever the
                 ' engine's state.

@@ -402,7 +402,7 @@ Public Class SAFURights
             ' A failed check copies the data layer's error text here, so the ErrorDescription
             ' attribute can report it later.
             If ISAFObject_IsValid = False Then
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
                 ISAFObject_IsValid = False
             ElseIf mData.EOF Then
                 ISAFObject_IsValid = True
@@ -435,7 +435,7 @@ Public Class SAFURights
 
                 ' Returns the text saved by the last failed IsValid check, not the data
                 ' layer's current error.
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     ISAFObject_Attributes = mErrorDescription
 
                 ' These three attributes are fixed by this class regardless of mData. Every

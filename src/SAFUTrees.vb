@@ -333,9 +333,9 @@ Public Class SAFUTrees
             Dim res As Boolean
             res = mData.IsValid
             If Not res Then
-                ' The error text is copied so that Attributes(SAFOA_IsValidErrorDescription) can return it.
+                ' The error text is copied so that Attributes(SAFErrorDescription) can return it.
                 ' It keeps the last failure's text until the next failure overwrites it.
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
             If mData.EOF Then
@@ -370,7 +370,7 @@ Public Class SAFUTrees
                     SAFServFunctions.ParamsValue(params, "I_SAFUTrees_IDSAFUSER", "Field_1") = "IDSAFUSER"
                     SAFServFunctions.ParamsValue(params, "I_SAFUTrees_IDSAFTREE", "Field_1") = "IDSAFTREE"
                     Attributes = params
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.safObjDeleteStructural
                     Return False

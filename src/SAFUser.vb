@@ -718,7 +718,7 @@ Public Class SAFUser
                                              {"VPIMadeOutVoucher", "IDSAFUSER", False}}
 
                     Attributes = mRet
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Attributes = mErrorDescription
                 Case ISAFObjectAttributeEnum.SAFOBJECT_CLASS
                     Attributes = False

@@ -306,10 +306,10 @@ Public Class SAFUserOption
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ISAFObject_IsValid = mData.IsValid
-            ' Keeps the generic object's error text so the SAFOA_IsValidErrorDescription attribute can return
+            ' Keeps the generic object's error text so the SAFErrorDescription attribute can return
             ' it after the check.
             If Not ISAFObject_IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Exit Property
             End If
             If mData.EOF Then
@@ -343,7 +343,7 @@ Public Class SAFUserOption
 
                     ISAFObject_Attributes = params
                     Exit Property
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     ISAFObject_Attributes = mErrorDescription
                     Exit Property
                 Case ISAFObjectAttributeEnum.saInlineEdit
@@ -408,7 +408,7 @@ Public Class SAFUserOption
         End Set
     End Property
     Public Sub New()
-        ' Starts empty so SAFOA_IsValidErrorDescription returns an empty string, not Nothing, before any
+        ' Starts empty so SAFErrorDescription returns an empty string, not Nothing, before any
         ' failed validity check.
         mErrorDescription = ""
     End Sub

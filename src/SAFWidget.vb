@@ -31,7 +31,7 @@ Public Class SAFWidget
             ' OrElse tests DBNull first, so CStr never sees a null Code.
             If (IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "") Then
                 ' The two translated texts are joined with no separator. The result is read back
-                ' through the SAFOA_IsValidErrorDescription attribute.
+                ' through the SAFErrorDescription attribute.
                 mErrorDescription = mSAFConnect.Parent.Translate("Code") & mSAFConnect.Parent.Translate("Err_MustHaveAValue")
                 Return False
             End If
@@ -380,7 +380,7 @@ Public Class SAFWidget
                     SAFServFunctions.ParamsValue(params, "U_SAFWidget_CODE", "Unique") = True
                     SAFServFunctions.ParamsValue(params, "U_SAFWidget_CODE", "Field_1") = "CODE"
                     Return params
-                Case ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' New and modified always read False and read-only always reads True, whatever the
                 ' backing object holds.

@@ -4,7 +4,7 @@
 Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum ISAFObjectAttributeEnum
-        SAFOA_IsValidErrorDescription = 1
+        SAFErrorDescription = 1
         AttrAllowExplicitIDSetting = 2
         AttrDefaultInterface = 3
         AttrInstanceClass = 4

@@ -27,7 +27,7 @@ Public Class CommandTests
             Dim vWidget As ISAFObject = vDb.Server.NewObject("SAFWidget")
             vWidget.AddNew()
             Assert.False(vWidget.IsValid)
-            Assert.Equal("Kood peab olema täidetud", CStr(vWidget.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("Kood peab olema täidetud", CStr(vWidget.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
         End Using
     End Sub
 

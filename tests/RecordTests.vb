@@ -93,14 +93,14 @@ Public Class RecordTests
             vForm.AddNew()
             vForm.Field("NAME") = "no code"
             Assert.False(vForm.IsValid)
-            Assert.Equal("CodeErr_MustHaveAValue", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("CodeErr_MustHaveAValue", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
 
             vDb.Add("SAFForms", "CODE", "SAFMain")
             vForm = vDb.Server.NewObject("SAFForms")
             vForm.Init()
             vForm.Field("NAME") = "changed"
             Assert.False(vForm.IsValid)
-            Assert.Equal("Err_SysRecordChange", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("Err_SysRecordChange", CStr(vForm.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
             vForm.CancelUpdate()
             Dim vError As Exception = Assert.ThrowsAny(Of Exception)(Function() vForm.Delete())
             Assert.Equal("Err_SysRecordDelete", vError.Message)
@@ -140,7 +140,7 @@ Public Class RecordTests
             Dim vObject As ISAFObject = vDb.Server.NewObject(pType)
             vObject.AddNew()
             Assert.False(vObject.IsValid)
-            Assert.Equal("CodeErr_MustHaveAValue", CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("CodeErr_MustHaveAValue", CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
 
             vDb.Add(pType, "CODE", "C1", "SYS_FLAGS", &H105)
             vObject.Init()
@@ -184,7 +184,7 @@ Public Class RecordTests
             vFile.Init()
             vFile.Field("FILEGUID") = ""
             Assert.False(vFile.IsValid)
-            Assert.Equal("FileGUIDErr_MustHaveAValue", CStr(vFile.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("FileGUIDErr_MustHaveAValue", CStr(vFile.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
         End Using
     End Sub
 
@@ -195,7 +195,7 @@ Public Class RecordTests
             vOption.AddNew()
             vOption.Field("SAFINDEX") = " safDocNo"
             Assert.False(vOption.IsValid)
-            Assert.Equal("Err_SysRecordChange", CStr(vOption.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+            Assert.Equal("Err_SysRecordChange", CStr(vOption.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
             vDb.Server.Attributes(SAFServerAttributeEnum.SysDiagnostic) = True
             Assert.True(vOption.IsValid)
         End Using

@@ -26,7 +26,7 @@ Public Class TestDb
         For i As Integer = 0 To pValues.Length - 1 Step 2
             vObject.Field(CStr(pValues(i))) = pValues(i + 1)
         Next
-        Assert.True(vObject.IsValid, CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFOA_IsValidErrorDescription)))
+        Assert.True(vObject.IsValid, CStr(vObject.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
         vObject.Update()
         Return CInt(vObject.Field("ID"))
     End Function
